@@ -1,0 +1,162 @@
+Imports System.Web
+Imports System.Web.Services
+Imports System.Web.Script.Services
+Imports System.Web.UI
+Imports System.Web.UI.WebControls
+Imports Cylaza.Sysatro.CAS.Core
+Imports Cylaza.Sysatro.CAS.Domain
+Imports System.Data
+Imports System.Text.RegularExpressions
+Imports System.IO
+Imports System.Drawing.Imaging
+Imports System.Drawing
+Imports System.Web.SessionState
+Imports System.Text
+
+Partial Class PharmacyStore_PharmacyStoreAjaxRequest
+    Inherits System.Web.UI.Page
+    Implements System.Web.SessionState.IRequiresSessionState
+
+#Region "Phrase 5 coding "
+
+#Region "Pharmacy Stock Adjustment"
+
+    Private Sub PS_GetItemBatchesForStockAdjustment(ByVal sWord As String, ByVal ItemCode As String, ByVal StoreCode As String)
+        Dim objGen As New GenFunction
+        Dim dr As DataRow
+        Try
+            Dim dt As New DataTable
+            Dim StrSql As New StringBuilder
+
+            Dim objCriteria As New Criteria
+            Dim objHospitalSettingDto As IndentHospitalSettingsDto = New IndentHospitalSettingsDto
+            Dim objIndentbll As New IndentBLL
+            objHospitalSettingDto = objIndentbll.GetHospitalSettings()
+            Dim DecimalCount As Decimal = Convert.ToDecimal(objHospitalSettingDto.HospitalDecimal)
+            Dim InvDecimalCount As Decimal = Convert.ToDecimal(objHospitalSettingDto.HospitalInventoryDecimal)
+            dt = New PharmacyStoreBLL().GetBatchDetailsForstockAdjustment(sWord.ToUpper(), ItemCode, StoreCode)
+
+            If Not IsNothing(dt) Then
+
+                StrSql.AppendLine("<div  class='tablestyle' style='overflow:hidden;width:99%;'>")
+                StrSql.AppendLine("<table  cellspacing='1' border='1px' style='border-top:none;width:100%;border: none;' id='TblAutocomplte'>")
+                StrSql.AppendLine("<tbody>")
+                StrSql.AppendLine("<tr><td><b>Batch#</b></td><td><b>Exp Date</b></td><td><b>Qty</b></td><td><b>Mrp</b></td><td><b>Supplier</b></td></tr>")
+                If dt.Rows.Count > 0 Then
+
+
+                    Dim i As Integer = 1
+                    Dim Rate As Double = 0.0
+                    Dim ItemType As String = ""
+                    Dim BatchRqd As String
+                    Dim batchnO As String
+                    For Each dr In dt.Rows
+                        Rate = dr.Item("ITN_PRATE")
+                        Select Case dr.Item("ITC_PURTYPE")
+                            Case "P"
+                                ItemType = "Pack"
+                            Case "N"
+                                ItemType = "No"
+                            Case "B"
+                                ItemType = "Box"
+                        End Select
+                        BatchRqd = dr("MCC_BATCHRQD")
+                        If BatchRqd = "N" Then
+
+                            batchnO = dr("ITC_BATCHNO")
+                            StrSql.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & Rate & "' batchNo='" & dr("ITC_BATCHNO") & "' isBatchRqd='" & dr("MCC_BATCHRQD") & "'expDate='" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "' data-sucode='" & dr("SU_CODE") & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "'data-itemType='" & ItemType & "' data-docno='" & dr("ITC_DOCNO") & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & dr("ITC_SLNO") & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "') data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & dr("TX_CODE") & "' data-barcode='" & dr("PDN_BARCODE") & "'  data-taxdesc='" & dr("TXC_DESC") & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & dr("SUC_NAME") & "' >" & "<td> </td><td> </td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), DecimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & dr("SUC_NAME") & "</td>" & "    " & "</tr>")
+
+                        ElseIf BatchRqd = "Y" Then
+
+
+                            StrSql.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & Rate & "' batchNO='" & dr("ITC_BATCHNO") & "' isBatchRqd='" & dr("MCC_BATCHRQD") & "' data-sucode='" & dr("SU_CODE") & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "'data-itemType='" & ItemType & "' data-docno='" & dr("ITC_DOCNO") & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & dr("ITC_SLNO") & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "') data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & dr("TX_CODE") & "' data-barcode='" & dr("PDN_BARCODE") & "'  data-taxdesc='" & dr("TXC_DESC") & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & dr("SUC_NAME") & "' >" & "<td>" & dr("ITC_BATCHNO") & "</td><td>" & If(IsDBNull(dr("ITD_EXPDATE")), "", objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy")) & "</td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), DecimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & dr("SUC_NAME") & "</td></tr>")
+
+                        End If
+                        i = i + 1
+                    Next
+
+
+                Else
+                    StrSql.AppendLine("<tr id='spnError'><td colspan='5'><b> No Data Found </b></td></tr>")
+                End If
+                StrSql.AppendLine("</div>")
+            End If
+            Response.Write(StrSql.ToString())
+        Catch ex As Exception
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+
+    Private Sub PO_Manufacturer(ByVal Word As String)
+        Dim objm As New PharmacyStoreBLL
+        Dim dt As DataTable
+        Dim dr As DataRow
+        dt = New DataTable
+        Dim sh As New StringBuilder
+        Try
+
+            dt = objm.GetManufacturer(Word)
+            If dt.Rows.Count > 0 And Not IsNothing(dt) Then
+                sh.AppendLine("<Ul>")
+            End If
+            For Each dr In dt.Rows
+                sh.AppendLine("<li><a style=;width:80%; float:left;padding:3px;' href='javascript:void(0)' onclick=""javascript:SelectManufacturer('" + HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("MFC_DESC").ToString)) + "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("MF_CODE").ToString)) & "' );"">" & HighlightWord(dr("MFC_DESC").ToString, Word) & "</a><div class=""Clear""></div> " & " </li>")
+            Next
+            If dt.Rows.Count > 0 Then
+                sh.AppendLine("</Ul>")
+            End If
+
+            Response.Write(sh.ToString())
+        Catch ex As Exception
+
+            Dim objGen As New GenFunction
+            sh.AppendLine("<Ul >Error ")
+            sh.AppendLine("</Ul>")
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+    Private Sub PO_Delivery(ByVal Word As String)
+        Dim objm As New PharmacyStoreBLL
+        Dim dt As DataTable
+        Dim dr As DataRow
+        dt = New DataTable
+        Dim sh As New StringBuilder
+        Try
+
+            dt = objm.GetDelivery(Word)
+            If dt.Rows.Count > 0 And Not IsNothing(dt) Then
+                sh.AppendLine("<Ul>")
+            End If
+            For Each dr In dt.Rows
+                sh.AppendLine("<li><a style=""width:100%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectDelivery('" + HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("POC_DESCRIPTION").ToString)) + "');"">" + HighlightWord(dr("POC_DESCRIPTION").ToString, Word) + "</a><div class=""Clear""></div> " + " </li>")
+            Next
+            If dt.Rows.Count > 0 Then
+                sh.AppendLine("</Ul>")
+            End If
+
+            Response.Write(sh.ToString())
+        Catch ex As Exception
+
+            Dim objGen As New GenFunction
+            sh.AppendLine("<Ul >Error ")
+            sh.AppendLine("</Ul>")
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+
+    Private Function HighlightWord(ByVal text As String, ByVal word As String) As String
+        If String.IsNullOrEmpty(word) Then Return HttpUtility.HtmlEncode(text)
+        Dim sb As New StringBuilder
+        Dim last As Integer = 0
+        For Each m As Match In Regex.Matches(text, Regex.Escape(word), RegexOptions.IgnoreCase)
+            sb.Append(HttpUtility.HtmlEncode(text.Substring(last, m.Index - last)))
+            sb.Append("<span style='color:red'>").Append(HttpUtility.HtmlEncode(word)).Append("</span>")
+            last = m.Index + m.Length
+        Next
+        sb.Append(HttpUtility.HtmlEncode(text.Substring(last)))
+        Return sb.ToString()
+    End Function
+#End Region
+#End Region
+
+End Class

@@ -1,0 +1,110 @@
+Imports System.IO
+Imports System.Web
+Imports System.Web.UI
+Imports System.Web.UI.WebControls
+Imports System.Data
+Imports System.Security.Cryptography
+Imports System.Text
+Imports System.Text.RegularExpressions
+Imports System.Data.SqlClient
+Imports Cylaza.Sysatro.CAS.Domain
+
+Partial Class PharmacyStore_PharmacyStoreAjaxRequest
+    Inherits System.Web.UI.Page
+#Region "Medicine Search Screen-used in Medication/Item order and prescription screens"
+    Public Sub PS_GetMedicineSingleBatchDetails(ByVal Word As String, ByVal StCode As String)
+        Try
+            Dim dt As New DataTable
+            Dim val As String = ""
+            Dim sb As New StringBuilder()
+            val = "(MEDDESC.IT_CODE LIKE '" & "%" + Word.ToUpper().Replace("'", "''") & "%'  OR MEDDESC.ITC_DESC like '" & "%" + Word.ToUpper().Replace("'", "''") & "%' OR MEDDESC.ITC_ALIAS LIKE '" & "%" + Word.ToUpper().Replace("'", "''") & "%')"
+            dt = New PharmacyStoreBLL().GetMedicineDetailsForIssue(StCode, val, "", "")
+            sb.AppendLine("<Ul>")
+            Dim dr As DataRow
+            Dim drr As DataRow
+            For Each dr In dt.Rows()
+                Dim NewDt As DataTable
+                NewDt = New PharmacyStoreBLL().GetBatchDetails("", dr("IT_CODE"), StCode, "")
+                drr = NewDt.Select("", "ITD_EXPDATE ASC").FirstOrDefault
+                If Not IsNothing(drr) Then
+                    sb.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectSingleMedicine('" & dr("ITC_DESC").ToString.Replace("'", "\'") & "','" & Server.UrlEncode(dr("IT_CODE")) & "', '" & dr("ITC_ALIAS") & "', '" & dr("MCC_ALIAS") & "','" & dr("MC_CODE") & "','" & dr("ITN_QOH") & "','" & dr("itc_purtype") & "','" & dr("itn_lprate") & "','" & dr("ITN_ORIGINALMRP") & "','" & dr("UNC_ALIAS") & "','" & dr("UN_CODE") & "','' ,'" & dr("itc_fretype") & "','" & dr("MCC_STOCKABLE") & "','" & dr("MCC_BATCHRQD") & "','" & drr("ITC_BATCHNO") & "','" & New GenFunction().GetDateString(drr("ITD_EXPDATE"), "dd/MM/yyyy") & "','" & drr("ITC_MRPTYPE") & "','" & drr("ITN_MRP") & "','" & drr("ITN_STRIP") & "','" & drr("ITN_PACK") & "','" & drr("TX_CODE") & "','" & drr("TXN_SALPER") & "','" & drr("TXN_PURPER") & "','" & drr("ITC_DOCNO") & "','" & New GenFunction().GetDateString(drr("ITD_DOCDT"), "dd/MM/yyyy") & "','" & drr("ITC_DOCTYPE") & "','" & drr("ITC_SLNO") & "','" & drr("ITN_PRATE") & "','" & drr("ITC_PURTYPE") & "','" & drr("SU_CODE") & "','" & FormatNumber(drr("ITN_QTY"), 0, , , TriState.False) & "','" & drr("PDN_BARCODE") & "','" & dr("BoxQty") & "','" & dr("ITN_PACK") & "','" & dr("ITN_STRIP") & "' );"">" & Regex.Replace(dr("ITC_DESC") & "(" & dr("ITC_ALIAS").ToString() & ")", Word.Replace(".", "\."), "<span style='color:red'>" + HttpUtility.HtmlEncode(Word).Replace("$", "$$") + "</span>", RegexOptions.IgnoreCase) & "</a><i>" & dr("MCC_ALIAS").ToString() & "</i> <i style=""padding-left:10px; float:right""> " & FormatNumber(dr("ITN_QOH"), 0, , , TriState.False) & "</i><div class=""Clear""></div> </li>")
+                End If
+            Next
+            sb.AppendLine("</Ul>")
+            Response.Write(sb.ToString)
+        Catch ex As Exception
+            Dim _GenFun As New GenFunction
+            _GenFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex)
+        End Try
+    End Sub
+    Public Sub PS_GetAltMedicineSingleBatchDetails(ByVal Word As String, ByVal StCode As String, ByVal sid As String, Optional itemcode As String = "")
+        Try
+            Dim dt As New DataTable, dr As DataRow, drr As DataRow
+            Dim sb As New StringBuilder()
+            Dim _PharmacyStoreBLL As New PharmacyStoreBLL
+            Dim val As String = ""
+            val = "(MEDDESC.IT_CODE LIKE '" & "%" + Word.ToUpper().Replace("'", "''") & "%'  OR MEDDESC.ITC_DESC like '" & "%" + Word.ToUpper().Replace("'", "''") & "%' OR MEDDESC.ITC_ALIAS LIKE '" & "%" + Word.ToUpper().Replace("'", "''") & "%')"
+            dt = _PharmacyStoreBLL.GetAlternateMedicineDetailsForIssue(StCode, val, "", itemcode)
+            If dt.Rows.Count > 0 Then
+                sb.AppendLine("<Ul>")
+                For Each dr In dt.Rows()
+                    Dim NewDt As DataTable
+                    NewDt = New PharmacyStoreBLL().GetBatchDetails("", dr("IT_CODE"), StCode, "")
+                    drr = NewDt.Select("", "ITD_EXPDATE ASC").FirstOrDefault
+                    If Not IsNothing(drr) Then
+                        sb.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectSingleMedicine('" & dr("ITC_DESC").ToString.Replace("'", "\'") & "','" & Server.UrlEncode(dr("IT_CODE")) & "', '" & dr("ITC_ALIAS") & "', '" & dr("MCC_ALIAS") & "','" & dr("MC_CODE") & "','" & dr("ITN_QOH") & "','" & dr("itc_purtype") & "','" & dr("itn_lprate") & "','" & dr("ITN_ORIGINALMRP") & "','" & dr("UNC_ALIAS") & "','" & dr("UN_CODE") & "','' ,'" & dr("itc_fretype") & "','" & dr("MCC_STOCKABLE") & "','" & dr("MCC_BATCHRQD") & "','" & drr("ITC_BATCHNO") & "','" & New GenFunction().GetDateString(drr("ITD_EXPDATE"), "dd/MM/yyyy") & "','" & drr("ITC_MRPTYPE") & "','" & drr("ITN_MRP") & "','" & drr("ITN_STRIP") & "','" & drr("ITN_PACK") & "','" & drr("TX_CODE") & "','" & drr("TXN_SALPER") & "','" & drr("TXN_PURPER") & "','" & drr("ITC_DOCNO") & "','" & New GenFunction().GetDateString(drr("ITD_DOCDT"), "dd/MM/yyyy") & "','" & drr("ITC_DOCTYPE") & "','" & drr("ITC_SLNO") & "','" & drr("ITN_PRATE") & "','" & drr("ITC_PURTYPE") & "','" & drr("SU_CODE") & "','" & drr("ITN_QTY") & "','" & drr("PDN_BARCODE") & "','" & drr("QtyInBox") & "','" & dr("ITC_MANUBARCODE") & "','" & dr("RKC_DESC") & "','" & HttpUtility.JavaScriptStringEncode(sid) & "' );"">" & Regex.Replace(dr("ITC_DESC") & "(" & dr("ITC_ALIAS").ToString() & ")", Word.Replace(".", "\."), "<span style='color:red'>" + HttpUtility.HtmlEncode(Word).Replace("$", "$$") + "</span>", RegexOptions.IgnoreCase) & "</a><i>" & dr("MCC_ALIAS").ToString() & "</i> <i style=""padding-left:10px; float:right""> " & dr("ITN_QOH").ToString() & "</i><div class=""Clear""></div> </li>")
+                    End If
+                Next
+                sb.AppendLine("</Ul>")
+            Else
+                sb.AppendLine("<Ul>")
+                sb.AppendLine("<li><a style='width:60%; float:left;cursor:default;' href='javascript:void(0)' >No data found</a><div class=""Clear""></div></li>")
+                sb.AppendLine("</Ul>")
+            End If
+            Response.Write(sb.ToString)
+        Catch ex As Exception
+            Dim _GenFun As New GenFunction
+            _GenFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex)
+        End Try
+    End Sub
+#End Region
+#Region "Sales Category "
+    Private Sub PS_SalesCategory(ByVal sFilter As String, ByVal senderName As String)
+        Dim dt As New DataTable
+        Dim sb As New StringBuilder
+        Dim SpliteValue() As String
+        Dim DisplayText As String = ""
+        Dim _PharmacyStoreBLL As New PharmacyStoreBLL
+        Try
+            sFilter = sFilter.ToUpper
+            dt = _PharmacyStoreBLL.GetSalesCategory(sFilter)
+            If dt.Rows.Count > 0 Then
+                sb.AppendLine("<Ul>")
+            End If
+
+            For Each dr As DataRow In dt.Rows
+                SpliteValue = sFilter.Split(" "c)
+                DisplayText = dr("MCC_DESC").ToString()
+                For i As Integer = 0 To SpliteValue.Count - 1
+                    If SpliteValue(i).Length > 0 Then
+                        DisplayText = Regex.Replace(DisplayText, SpliteValue(i).Replace(".", "\.").Replace("(", "\(").Replace(")", "\)"), "<<" + HttpUtility.HtmlEncode(SpliteValue(i)).Replace("$", "$$") + ">>", RegexOptions.IgnoreCase)
+                    End If
+                Next
+                DisplayText = DisplayText.Replace("<<", "<span style='color:red'>")
+                DisplayText = DisplayText.Replace(">>", "</span>")
+                sb.AppendLine("<li><a href=""javascript:InsertCategories('" + dr("MC_CODE").ToString.Trim + "','" + dr("MCC_DESC").ToString.Trim + "','" + HttpUtility.JavaScriptStringEncode(senderName).Replace("%", "\u0025") + "');"">" + DisplayText + "</a></li>")
+            Next
+            If dt.Rows.Count > 0 Then
+                sb.AppendLine("</Ul>")
+            End If
+            Response.Write(sb.ToString)
+        Catch ex As Exception
+            Dim _GenFun As New GenFunction
+            _GenFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex)
+        Finally
+            dt.Dispose()
+        End Try
+    End Sub
+#End Region
+
+End Class
