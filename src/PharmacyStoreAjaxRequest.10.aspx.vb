@@ -1,7 +1,7 @@
 Imports System.Web.Services
 Imports System.Web.Script.Services
 Imports System.Web.Script.Serialization
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Domain
 Imports Cylaza.Sysatro.CAS.Domain.Lookup
 Imports Cylaza.Sysatro.CAS.Infrastructure.ExceptionManagement
 Imports System.IO

@@ -144,7 +144,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
         filterCondi = "  AND SISMEDMAST.SI_NO LIKE '%" & isno.Replace("'", "''") & "%' "
       End If
       If issdate <> "" Then
-        filterCondi = filterCondi & " AND TO_CHAR (SISMEDMAST.SID_DATE, 'dd/mm/yyyy') = '" & dtisss.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & "' "
+        filterCondi = filterCondi & " AND TO_CHAR (SISMEDMAST.SID_DATE, 'dd/mm/yyyy') = '" & dtisss.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "' "
       End If
       dtIssueInfo = objIndPre.LoadstoreDetails(stcode, filterCondi)
       sbHTML.AppendLine("<div id='divStoreissue' class='LGShadow' >")

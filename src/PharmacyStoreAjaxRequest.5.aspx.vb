@@ -4,7 +4,7 @@ Imports System.Web.Script.Services
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports Cylaza.Sysatro.CAS.Core
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Domain
 Imports System.Data
 Imports System.Text.RegularExpressions
 Imports System.IO
@@ -87,6 +87,33 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
         End Try
     End Sub
 
+    Private Sub PS_GetItemBatches(ByVal sWord As String, ByVal ItemCode As String, ByVal StoreCode As String, ByVal sFrom As String)
+        Dim objGen As New GenFunction
+        Try
+            Dim StrSql As New StringBuilder
+            Dim dt As DataTable = New PharmacyStoreBLL().GetBatchDetails(sWord.ToUpper(), ItemCode, StoreCode, sFrom)
+
+            StrSql.AppendLine("<div  class='tablestyle' style='overflow:hidden;width:99%;'>")
+            StrSql.AppendLine("<table  cellspacing='1' border='1px' style='border-top:none;width:100%;border: none;' id='TblAutocomplte'>")
+            StrSql.AppendLine("<tbody>")
+            StrSql.AppendLine("<tr><td><b>Batch#</b></td><td><b>Exp Date</b></td><td><b>Qty</b></td><td><b>Mrp</b></td><td><b>Supplier</b></td></tr>")
+            If dt.Rows.Count > 0 Then
+                Dim i As Integer = 1
+                For Each dr As DataRow In dt.Rows
+                    StrSql.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & dr("ITN_PRATE") & "' data-batchno='" & dr("ITC_BATCHNO") & "' data-expirydate='" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "' data-sucode='" & dr("SU_CODE") & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "' data-docno='" & dr("ITC_DOCNO") & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & dr("ITC_SLNO") & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "' data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & dr("TX_CODE") & "' data-barcode='" & dr("PDN_BARCODE") & "' data-taxdesc='" & dr("TXC_DESC") & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & dr("SUC_NAME") & "' >" & "<td>" & dr("ITC_BATCHNO") & "</td><td>" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "</td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), decimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & dr("SUC_NAME") & "</td></tr>")
+                    i = i + 1
+                Next
+            Else
+                StrSql.AppendLine("<tr id='spnError'><td colspan='5'><b> No Data Found </b></td></tr>")
+            End If
+            StrSql.AppendLine("</tbody></table>")
+            StrSql.AppendLine("</div>")
+            Response.Write(StrSql.ToString())
+        Catch ex As Exception
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+
     Private Sub PO_Manufacturer(ByVal Word As String)
         Dim objm As New PharmacyStoreBLL
         Dim dt As DataTable
@@ -144,18 +171,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
         End Try
     End Sub
 
-    Private Function HighlightWord(ByVal text As String, ByVal word As String) As String
-        If String.IsNullOrEmpty(word) Then Return HttpUtility.HtmlEncode(text)
-        Dim sb As New StringBuilder
-        Dim last As Integer = 0
-        For Each m As Match In Regex.Matches(text, Regex.Escape(word), RegexOptions.IgnoreCase)
-            sb.Append(HttpUtility.HtmlEncode(text.Substring(last, m.Index - last)))
-            sb.Append("<span style='color:red'>").Append(HttpUtility.HtmlEncode(word)).Append("</span>")
-            last = m.Index + m.Length
-        Next
-        sb.Append(HttpUtility.HtmlEncode(text.Substring(last)))
-        Return sb.ToString()
-    End Function
 #End Region
 #End Region
 

@@ -140,10 +140,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
         End Try
     End Sub
 
-    Private Shared Function HighlightWord(text As String, word As String) As String
-        Return Regex.Replace(text, Regex.Escape(word), "<span style='color:red'>" & HttpUtility.HtmlEncode(word).Replace("$", "$$") & "</span>", RegexOptions.IgnoreCase)
-    End Function
-
 #Region "---Material Requisition Code"
 
 

@@ -1,4 +1,4 @@
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Domain
 Imports System.Web
 Imports System.Web.Services
 Imports System.Web.Services.Protocols

@@ -1,5 +1,5 @@
 Imports System.Web.Services
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Domain
 Imports System.Xml.Serialization
 Imports System.Xml.XPath
 Imports System.Data.SqlClient

@@ -11,7 +11,7 @@ Imports System.Net.Mail
 Imports Cylaza.Mediware.CAS.Domain
 Imports Cylaza.Mediware.CAS.Core
 
-Partial Class PharmacyStore_PharmacyStoreAjaxRequest
+Partial Public Class PharmacyStore_PharmacyStoreAjaxRequest
     Inherits System.Web.UI.Page
     Dim sysdate As Date
     Dim decimalCount As Decimal

@@ -7,7 +7,7 @@ Imports System.Security.Cryptography
 Imports System.Text
 Imports System.Text.RegularExpressions
 Imports System.Data.SqlClient
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Domain
 
 Partial Class PharmacyStore_PharmacyStoreAjaxRequest
     Inherits System.Web.UI.Page

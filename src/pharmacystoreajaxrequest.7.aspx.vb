@@ -1,8 +1,7 @@
 #Region "Imports"
 
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Domain
 Imports Cylaza
-Imports System.Drawing
 Imports System.Data.SqlClient
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
@@ -238,14 +237,5 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
 #End Region
 
 #End Region
-
-    Private Function HighlightWord(ByVal text As String, ByVal word As String) As String
-        Dim marked As String = "<span style='color:red'>" & System.Web.HttpUtility.HtmlEncode(word) & "</span>"
-        Dim parts As String() = System.Text.RegularExpressions.Regex.Split(text, System.Text.RegularExpressions.Regex.Escape(word), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-        For i As Integer = 0 To parts.Length - 1
-            parts(i) = System.Web.HttpUtility.HtmlEncode(parts(i))
-        Next
-        Return String.Join(marked, parts)
-    End Function
 
 End Class
