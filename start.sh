@@ -5,8 +5,9 @@ set -e
 cd "$(dirname "$0")"
 RUN="$PWD/.run"
 PORT="${PORT:-8080}"
-if [ -f "$RUN/nginx.pid" ]; then kill "$(cat "$RUN/nginx.pid")" 2>/dev/null || true; rm -f "$RUN/nginx.pid"; fi
-if [ -f "$RUN/fastcgi.pid" ]; then kill "$(cat "$RUN/fastcgi.pid")" 2>/dev/null || true; rm -f "$RUN/fastcgi.pid"; fi
+for p in nginx fastcgi; do
+  if [ -f "$RUN/$p.pid" ]; then kill "$(cat "$RUN/$p.pid")" 2>/dev/null || true; rm -f "$RUN/$p.pid"; fi
+done
 [ "$1" = stop ] && exit 0
 mkdir -p "$RUN"
 
