@@ -2,8 +2,6 @@ Imports Xunit
 
 ' Item searches: the item master with the store's stock, and its filters.
 Public Class ItemTests
-    Private Const Mark As String = "<span style='color:red'>"
-
     <Fact>
     Public Sub INPN_GetMedicineGivesTheStockFigures()
         Dim answer As String = New Page().Ask("INPN_GetMedicine", "stcode", "S1", "Word", "para")

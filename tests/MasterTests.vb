@@ -2,8 +2,6 @@ Imports Xunit
 
 ' Master look-ups: each lists the rows whose description holds the word, with the word marked.
 Public Class MasterTests
-    Private Const Mark As String = "<span style='color:red'>"
-
     <Fact>
     Public Sub INPN_GetSupplierListsSuppliersWithCurrencyAndGst()
         Dim answer As String = New Page().Ask("INPN_GetSupplier", "Word", "acme", "Ctrl", "c1", "GST", "Y")
@@ -58,7 +56,7 @@ Public Class MasterTests
         Dim answer As String = New Page().Ask("PO_Terms", "Word", "adv")
         Assert.Contains("InsertForm('ADVANCE TERMS','2');"">" & Mark & "adv</span>ANCE TERMS", answer)
         Assert.DoesNotContain("STANDARD", answer)
-        Assert.Contains("<li><a><span style='color:red'>No Data Found</span></a><li>", New Page().Ask("PO_Terms", "Word", "zzz"))
+        Assert.Contains("<li><a>" & Mark & "No Data Found</span></a><li>", New Page().Ask("PO_Terms", "Word", "zzz"))
     End Sub
 
     <Fact>

@@ -28,3 +28,10 @@ Public Class Page
         Return Get_(url)
     End Function
 End Class
+
+Public Module Markup
+    ''' <summary>
+    ''' What the page writes before the searched word that it marks in a description.
+    ''' </summary>
+    Public Const Mark As String = "<span style='color:red'>"
+End Module

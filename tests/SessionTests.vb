@@ -37,7 +37,8 @@ Public Class SessionTests
         ' Word is missing, so the handler's Word.ToUpper() throws.
         Assert.Equal("", New Page().Ask("PS_GetItemBatchesForStockAdjustment", "ItemCode", "IT1", "StoreCode", "S1", "Check", "logged"))
         Dim log As String = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../src/App_Data/ErrorLog.txt")
-        Assert.Contains("Method : PS_GetItemBatchesForStockAdjustment , Exception: ", System.IO.File.ReadAllText(log))
-        Assert.Contains("Check=logged", System.IO.File.ReadAllText(log))
+        Dim logged As String = System.IO.File.ReadAllText(log)
+        Assert.Contains("Method : PS_GetItemBatchesForStockAdjustment , Exception: ", logged)
+        Assert.Contains("Check=logged", logged)
     End Sub
 End Class

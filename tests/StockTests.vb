@@ -2,8 +2,6 @@ Imports Xunit
 
 ' Stock lists for issue and return, alternates, item master enquiry and the re-order report.
 Public Class StockTests
-    Private Const Mark As String = "<span style='color:red'>"
-
     <Fact>
     Public Sub PS_GetMedicineListListsTheItemsOnHandInTheStoresDecimals()
         Dim user As New Page()

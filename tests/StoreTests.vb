@@ -2,8 +2,6 @@ Imports Xunit
 
 ' Stores, outlets, clinics, store issues and pending stock.
 Public Class StoreTests
-    Private Const Mark As String = "<span style='color:red'>"
-
     <Fact>
     Public Sub INPN_GetOutletListsTheOutletsOfTheSessionsHospital()
         Dim user As New Page()
