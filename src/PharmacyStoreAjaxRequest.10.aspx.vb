@@ -34,14 +34,14 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In DtPoTermsTempList.Rows
-                sb.AppendLine("<li><a href=""javascript:InsertForm('" & dr("POC_TEMPLATENAME").ToString.Replace("'", "''") & "','" & dr("PO_SLNO") & "');"">" & HighlightMatches(dr("POC_TEMPLATENAME").ToString.Replace("'", "''"), word.Replace("'", "''"), word.ToString.Replace("'", "''")) & "</a></li>")
+                sb.AppendLine("<li><a href=""javascript:InsertForm('" & JsArg(dr("POC_TEMPLATENAME")).Replace("%", "\u0025") & "','" & dr("PO_SLNO") & "');"">" & HighlightMatches(dr("POC_TEMPLATENAME").ToString, word, word) & "</a></li>")
             Next
 
             If DtPoTermsTempList.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
             Else
                 sb.AppendLine("<Ul>")
-                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 sb.AppendLine("</Ul>")
             End If
             Response.Write(sb.ToString())
@@ -65,7 +65,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                 sw.AppendLine("<Ul>")
 
                 For Each drDrugInfo As DataRow In dtStores.Rows
-                    sw.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectStore('" & drDrugInfo("PSC_DESC").ToString().Replace("'", "\'") & "','" & drDrugInfo("ST_CODE") & "');"">" & HighlightMatches(drDrugInfo("PSC_DESC").ToString(), word, word.ToUpper()) & "</a></li>")
+                    sw.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectStore('" & JsArg(drDrugInfo("PSC_DESC")) & "','" & JsArg(drDrugInfo("ST_CODE")) & "');"">" & HighlightMatches(drDrugInfo("PSC_DESC").ToString(), word, word.ToUpper()) & "</a></li>")
 
                 Next
 
@@ -91,12 +91,12 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             If DtVndrDetails.Rows.Count > 0 Then
                 sw.AppendLine("<Ul style='white-space: nowrap;'>")
                 For Each dr As DataRow In DtVndrDetails.Rows
-                    sw.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRack('" & StrConv(dr("RKC_DESC"), VbStrConv.ProperCase) & "','" & dr("RK_CODE") & "');"">" & HighlightMatches(CStr(IIf(Len(dr("RKC_DESC")) > 50, Left(StrConv(Trim(dr("RKC_DESC")), VbStrConv.ProperCase), 47) & "...", StrConv(Trim(dr("RKC_DESC")), VbStrConv.ProperCase))), word, word) & "</a></li>")
+                    sw.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRack('" & JsArg(StrConv(dr("RKC_DESC"), VbStrConv.ProperCase)) & "','" & JsArg(dr("RK_CODE")) & "');"">" & HighlightMatches(CStr(IIf(Len(dr("RKC_DESC")) > 50, Left(StrConv(Trim(dr("RKC_DESC")), VbStrConv.ProperCase), 47) & "...", StrConv(Trim(dr("RKC_DESC")), VbStrConv.ProperCase))), word, word) & "</a></li>")
                 Next
                 sw.AppendLine("</Ul>")
             Else
                 sw.AppendLine("<Ul>")
-                sw.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sw.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 sw.AppendLine("</Ul>")
             End If
             Response.Write(sw.ToString())
@@ -116,12 +116,12 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             If DtPaymentDetails.Rows.Count > 0 Then
                 sw.AppendLine("<Ul style='white-space: nowrap;'>")
                 For Each dr As DataRow In DtPaymentDetails.Rows
-                    sw.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPoPayment('" & StrConv(dr("PMC_DESC"), VbStrConv.ProperCase) & "','" & dr("PM_CODE") & "');"">" & HighlightMatches(CStr(IIf(Len(dr("PMC_DESC")) > 50, Left(StrConv(Trim(dr("PMC_DESC")), VbStrConv.ProperCase), 47) & "...", StrConv(Trim(dr("PMC_DESC")), VbStrConv.ProperCase))), word, word) & "</a></li>")
+                    sw.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertPoPayment('" & JsArg(StrConv(dr("PMC_DESC"), VbStrConv.ProperCase)) & "','" & JsArg(dr("PM_CODE")) & "');"">" & HighlightMatches(CStr(IIf(Len(dr("PMC_DESC")) > 50, Left(StrConv(Trim(dr("PMC_DESC")), VbStrConv.ProperCase), 47) & "...", StrConv(Trim(dr("PMC_DESC")), VbStrConv.ProperCase))), word, word) & "</a></li>")
                 Next
                 sw.AppendLine("</Ul>")
             Else
                 sw.AppendLine("<Ul>")
-                sw.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sw.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 sw.AppendLine("</Ul>")
             End If
             Response.Write(sw.ToString())

@@ -23,7 +23,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
       If dtMain.Rows.Count > 0 And Not IsNothing(dtMain) Then
         sbHTML.AppendLine("<Ul>")
         For Each dr As DataRow In dtMain.Rows
-          sbHTML.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectOutlet('" & dr.Item("OUC_DESC").ToString().Replace("'", "\'") & "','" & dr.Item("OU_CODE") & "','" & dr.Item("OUC_STOCK").ToString().Trim() & "','" & dr.Item("OUC_TYPE").ToString().Trim() & "','" & dr.Item("OUC_TRANSFERCLINIC").ToString().Trim() & "','" & dr.Item("CLINIC").ToString().Trim() & "');"">" & HighlightMatch(dr.Item("OUC_DESC").ToString(), Word) & "</a></li>")
+          sbHTML.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectOutlet('" & JsArg(dr.Item("OUC_DESC")) & "','" & JsArg(dr.Item("OU_CODE")) & "','" & JsArg(dr.Item("OUC_STOCK").ToString().Trim()) & "','" & JsArg(dr.Item("OUC_TYPE").ToString().Trim()) & "','" & JsArg(dr.Item("OUC_TRANSFERCLINIC").ToString().Trim()) & "','" & JsArg(dr.Item("CLINIC").ToString().Trim()) & "');"">" & HighlightMatch(dr.Item("OUC_DESC").ToString(), Word) & "</a></li>")
         Next
         sbHTML.AppendLine("</Ul>")
       Else
@@ -44,13 +44,13 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
     Dim sbHTML As New StringBuilder
     Try
       Dim SQLStr As String
-      SQLStr = " OUC_DESC like '%" & Word.ToUpper().Replace("'", "''") & "%' AND OUTLET.OUC_MHCODE = '" & OutletCode.Replace("'", "''") & "'"
+      SQLStr = " UPPER(OUC_DESC) like '%" & Word.ToUpper().Replace("'", "''") & "%' AND OUTLET.OUC_MHCODE = '" & OutletCode.Replace("'", "''") & "'"
       dtMain = objIND.GetOutlets(SQLStr)
       If dtMain.Rows.Count > 0 And Not IsNothing(dtMain) Then
         sbHTML.AppendLine("<Ul>")
       End If
       For Each dr As DataRow In dtMain.Rows
-        sbHTML.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectOutlet('" & dr.Item("OUC_DESC").ToString().Replace("'", "\'") & "','" & dr.Item("OU_CODE") & "','" & dr.Item("OUC_STOCK").ToString().Trim() & "');"">" & HighlightMatch(dr.Item("OUC_DESC").ToString(), Word) & "</a></li>")
+        sbHTML.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectOutlet('" & JsArg(dr.Item("OUC_DESC")) & "','" & JsArg(dr.Item("OU_CODE")) & "','" & JsArg(dr.Item("OUC_STOCK").ToString().Trim()) & "');"">" & HighlightMatch(dr.Item("OUC_DESC").ToString(), Word) & "</a></li>")
       Next
       If dtMain.Rows.Count > 0 Then
         sbHTML.AppendLine("</Ul>")
@@ -79,11 +79,11 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
 
       For Each dr As DataRow In dtMain.Rows
 
-        sbHTML.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectMedicine('" & dr.Item("ITC_DESC").ToString().Replace("'", "\'") &
-                          "','" & Server.UrlEncode(dr.Item("IT_CODE")) & "','" & dr.Item("UNC_DESC") & "','" & dr.Item("store_stk") &
+        sbHTML.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectMedicine('" & JsArg(dr.Item("ITC_DESC")) &
+                          "','" & JsArg(Server.UrlEncode(dr.Item("IT_CODE"))) & "','" & JsArg(dr.Item("UNC_DESC")) & "','" & dr.Item("store_stk") &
                           "','" & dr.Item("Loc_stock") & "','" & dr.Item("saleqty") & "','" & dr.Item("ITN_LPRATE") & "','" & dr.Item("PSTITN_QOH") & "','" & dr.Item("ROLQTY") & "');"">" & HighlightMatch(dr.Item("ITC_DESC").ToString(), Word) &
                           "</a><span style=""padding-right:8px; float:left;color:gray;"">" & IIf(dr.Item("PSTITN_QOH").ToString() <> "0", "QOH:(" & dr.Item("PSTITN_QOH").ToString & ")", "") &
-                          "</span><i>" & dr.Item("MCC_ALIAS").ToString & "</i> <i style=""padding-left:10px; float:right""> " & dr.Item("ITN_QOH").ToString & "</i><div class=""Clear""></div> </li>")
+                          "</span><i>" & HttpUtility.HtmlEncode(dr.Item("MCC_ALIAS").ToString) & "</i> <i style=""padding-left:10px; float:right""> " & dr.Item("ITN_QOH").ToString & "</i><div class=""Clear""></div> </li>")
       Next
       If dtMain.Rows.Count > 0 Then
         sbHTML.AppendLine("</Ul>")
@@ -115,12 +115,12 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
       If dtMain.Rows.Count > 0 And Not IsNothing(dtMain) Then
         sbHTML.AppendLine("<Ul>")
         For Each dr As DataRow In dtMain.Rows
-          sbHTML.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectSupplier('" & dr.Item("SUC_NAME").ToString().Replace("'", "\'") & "','" & dr.Item("SU_CODE") & "','" & HttpUtility.JavaScriptStringEncode(Ctrl) & "','" & dr.Item("CR_NAME") & "','" & dr.Item("suc_currency") & "','" & dr.Item("suc_delivery") & "','" & dr.Item("cr_rate") & "','" & dr.Item("SUC_IGST") & "','" & dr.Item("SUC_GSTIN") & "');"">" & HighlightMatch(dr.Item("SUC_NAME").ToString(), Word) & "</a></li>")
+          sbHTML.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectSupplier('" & JsArg(dr.Item("SUC_NAME")) & "','" & JsArg(dr.Item("SU_CODE")) & "','" & JsArg(Ctrl) & "','" & JsArg(dr.Item("CR_NAME")) & "','" & JsArg(dr.Item("suc_currency")) & "','" & JsArg(dr.Item("suc_delivery")) & "','" & dr.Item("cr_rate") & "','" & JsArg(dr.Item("SUC_IGST")) & "','" & JsArg(dr.Item("SUC_GSTIN")) & "');"">" & HighlightMatch(dr.Item("SUC_NAME").ToString(), Word) & "</a></li>")
         Next
         sbHTML.AppendLine("</Ul>")
       Else
         sbHTML.AppendLine("<Ul>")
-        sbHTML.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+        sbHTML.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
         sbHTML.AppendLine("</Ul>")
       End If
       Response.Write(sbHTML.ToString())
@@ -168,11 +168,11 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
         colCount = colCount + 1
         sbHTML.AppendLine("<tr>")
         sbHTML.AppendLine("<td class='TAL W2'>" & colCount & "</td>")
-        sbHTML.AppendLine("<td  class='TAL'>" & drOrd.Item("SI_NO") & "<input id='hdnsislno' type='hidden'  data-sislno='" & drOrd.Item("SIC_SLNO") & "' class ='noclass' /></td>")
+        sbHTML.AppendLine("<td  class='TAL'>" & HttpUtility.HtmlEncode(drOrd.Item("SI_NO")) & "<input id='hdnsislno' type='hidden'  data-sislno='" & HttpUtility.HtmlEncode(drOrd.Item("SIC_SLNO")) & "' class ='noclass' /></td>")
         sbHTML.AppendLine("<td  class='TAL'>" & drOrd.Item("SID_DATE") & "</td>")
-        sbHTML.AppendLine("<td  class='TAL'>" & drOrd.Item("OUC_DESC") & "</td>")
-        sbHTML.AppendLine("<td  class='TAL'>" & drOrd.Item("SIC_ISSUEDBY") & "</td>")
-        sbHTML.AppendLine("<td  class='TAL'>" & drOrd.Item("SIC_RECVDBY") & "</td>")
+        sbHTML.AppendLine("<td  class='TAL'>" & HttpUtility.HtmlEncode(drOrd.Item("OUC_DESC")) & "</td>")
+        sbHTML.AppendLine("<td  class='TAL'>" & HttpUtility.HtmlEncode(drOrd.Item("SIC_ISSUEDBY")) & "</td>")
+        sbHTML.AppendLine("<td  class='TAL'>" & HttpUtility.HtmlEncode(drOrd.Item("SIC_RECVDBY")) & "</td>")
         sbHTML.AppendLine("<td class='TAR W10' >" & drOrd.Item("SIN_AMOUNT") & "</td>")
         sbHTML.AppendLine("</tr>")
       Next
@@ -197,13 +197,13 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
     Dim sbHTML As New StringBuilder
     Try
       Dim SQLStr As String
-      SQLStr = " SUC_NAME like '%" & Word.ToUpper().Replace("'", "''") & "%'  and rownum <=50    "
+      SQLStr = " UPPER(SUC_NAME) like '%" & Word.ToUpper().Replace("'", "''") & "%'  and rownum <=50    "
       dtMain = objIND.GetSupplier(SQLStr, "", "", "")
       If dtMain.Rows.Count > 0 And Not IsNothing(dtMain) Then
         sbHTML.AppendLine("<Ul>")
       End If
       For Each dr As DataRow In dtMain.Rows
-        sbHTML.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectSupplier('" & dr.Item("SUC_NAME").ToString().Replace("'", "\'") & "','" & dr.Item("SU_CODE") & "','" & HttpUtility.JavaScriptStringEncode(sid) & "');"">" & HighlightMatch(dr.Item("SUC_NAME").ToString(), Word) & "</a></li>")
+        sbHTML.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectSupplier('" & JsArg(dr.Item("SUC_NAME")) & "','" & JsArg(dr.Item("SU_CODE")) & "','" & JsArg(sid) & "');"">" & HighlightMatch(dr.Item("SUC_NAME").ToString(), Word) & "</a></li>")
       Next
       If dtMain.Rows.Count > 0 Then
         sbHTML.AppendLine("</Ul>")
@@ -221,13 +221,13 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
     Dim sbHTML As New StringBuilder
     Try
       Dim SQLStr As String
-      SQLStr = " DAC_DESC like '%" & Word.ToUpper().Replace("'", "''") & "%'  and rownum <=50    "
+      SQLStr = " UPPER(DAC_DESC) like '%" & Word.ToUpper().Replace("'", "''") & "%'  and rownum <=50    "
       dtMain = objIND.GetAuthority(SQLStr)
       If dtMain.Rows.Count > 0 And Not IsNothing(dtMain) Then
         sbHTML.AppendLine("<Ul>")
       End If
       For Each dr As DataRow In dtMain.Rows
-        sbHTML.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectAuthority('" & dr.Item("DAC_DESC").ToString().Replace("'", "\'") & "','" & dr.Item("DA_CODE") & "','" & HttpUtility.JavaScriptStringEncode(sid) & "');"">" & HighlightMatch(dr.Item("DAC_DESC").ToString(), Word) & "</a></li>")
+        sbHTML.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectAuthority('" & JsArg(dr.Item("DAC_DESC")) & "','" & JsArg(dr.Item("DA_CODE")) & "','" & JsArg(sid) & "');"">" & HighlightMatch(dr.Item("DAC_DESC").ToString(), Word) & "</a></li>")
       Next
       If dtMain.Rows.Count > 0 Then
         sbHTML.AppendLine("</Ul>")
@@ -243,10 +243,10 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
     Dim sb As New StringBuilder
     Dim last As Integer = 0
     If word <> "" Then
-      Dim marked As String = "<span style='color:red'>" & HttpUtility.HtmlEncode(word) & "</span>"
+      Dim marked As String = "<span style='color:red'>{0}</span>"
       For Each m As Match In Regex.Matches(text, Regex.Escape(word), RegexOptions.IgnoreCase)
         sb.Append(HttpUtility.HtmlEncode(text.Substring(last, m.Index - last)))
-        sb.Append(marked)
+        sb.Append(String.Format(marked, HttpUtility.HtmlEncode(m.Value)))
         last = m.Index + m.Length
       Next
     End If

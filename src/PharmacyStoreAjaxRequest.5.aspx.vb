@@ -51,7 +51,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                     Dim BatchRqd As String
                     Dim batchnO As String
                     For Each dr In dt.Rows
-                        Rate = dr.Item("ITN_PRATE")
+                        Rate = If(IsDBNull(dr.Item("ITN_PRATE")), 0, dr.Item("ITN_PRATE"))
                         Select Case dr.Item("ITC_PURTYPE")
                             Case "P"
                                 ItemType = "Pack"
@@ -64,12 +64,12 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                         If BatchRqd = "N" Then
 
                             batchnO = dr("ITC_BATCHNO")
-                            StrSql.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & Rate & "' batchNo='" & dr("ITC_BATCHNO") & "' isBatchRqd='" & dr("MCC_BATCHRQD") & "'expDate='" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "' data-sucode='" & dr("SU_CODE") & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "'data-itemType='" & ItemType & "' data-docno='" & dr("ITC_DOCNO") & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & dr("ITC_SLNO") & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "') data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & dr("TX_CODE") & "' data-barcode='" & dr("PDN_BARCODE") & "'  data-taxdesc='" & dr("TXC_DESC") & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & dr("SUC_NAME") & "' >" & "<td> </td><td> </td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), DecimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & dr("SUC_NAME") & "</td>" & "    " & "</tr>")
+                            StrSql.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & Rate & "' batchNo='" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "' isBatchRqd='" & dr("MCC_BATCHRQD") & "'expDate='" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "' data-sucode='" & HttpUtility.HtmlEncode(dr("SU_CODE")) & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "'data-itemType='" & ItemType & "' data-docno='" & HttpUtility.HtmlEncode(dr("ITC_DOCNO")) & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & HttpUtility.HtmlEncode(dr("ITC_SLNO")) & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "') data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & HttpUtility.HtmlEncode(dr("TX_CODE")) & "' data-barcode='" & HttpUtility.HtmlEncode(dr("PDN_BARCODE")) & "'  data-taxdesc='" & HttpUtility.HtmlEncode(dr("TXC_DESC")) & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "' >" & "<td> </td><td> </td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), DecimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "</td>" & "    " & "</tr>")
 
                         ElseIf BatchRqd = "Y" Then
 
 
-                            StrSql.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & Rate & "' batchNO='" & dr("ITC_BATCHNO") & "' isBatchRqd='" & dr("MCC_BATCHRQD") & "' data-sucode='" & dr("SU_CODE") & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "'data-itemType='" & ItemType & "' data-docno='" & dr("ITC_DOCNO") & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & dr("ITC_SLNO") & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "') data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & dr("TX_CODE") & "' data-barcode='" & dr("PDN_BARCODE") & "'  data-taxdesc='" & dr("TXC_DESC") & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & dr("SUC_NAME") & "' >" & "<td>" & dr("ITC_BATCHNO") & "</td><td>" & If(IsDBNull(dr("ITD_EXPDATE")), "", objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy")) & "</td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), DecimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & dr("SUC_NAME") & "</td></tr>")
+                            StrSql.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & Rate & "' batchNO='" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "' isBatchRqd='" & dr("MCC_BATCHRQD") & "' data-sucode='" & HttpUtility.HtmlEncode(dr("SU_CODE")) & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "'data-itemType='" & ItemType & "' data-docno='" & HttpUtility.HtmlEncode(dr("ITC_DOCNO")) & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & HttpUtility.HtmlEncode(dr("ITC_SLNO")) & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "') data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & HttpUtility.HtmlEncode(dr("TX_CODE")) & "' data-barcode='" & HttpUtility.HtmlEncode(dr("PDN_BARCODE")) & "'  data-taxdesc='" & HttpUtility.HtmlEncode(dr("TXC_DESC")) & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "' >" & "<td>" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "</td><td>" & If(IsDBNull(dr("ITD_EXPDATE")), "", objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy")) & "</td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), DecimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "</td></tr>")
 
                         End If
                         i = i + 1
@@ -79,6 +79,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                 Else
                     StrSql.AppendLine("<tr id='spnError'><td colspan='5'><b> No Data Found </b></td></tr>")
                 End If
+                StrSql.AppendLine("</tbody></table>")
                 StrSql.AppendLine("</div>")
             End If
             Response.Write(StrSql.ToString())
@@ -100,7 +101,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             If dt.Rows.Count > 0 Then
                 Dim i As Integer = 1
                 For Each dr As DataRow In dt.Rows
-                    StrSql.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & dr("ITN_PRATE") & "' data-batchno='" & dr("ITC_BATCHNO") & "' data-expirydate='" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "' data-sucode='" & dr("SU_CODE") & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "' data-docno='" & dr("ITC_DOCNO") & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & dr("ITC_SLNO") & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "' data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & dr("TX_CODE") & "' data-barcode='" & dr("PDN_BARCODE") & "' data-taxdesc='" & dr("TXC_DESC") & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & dr("SUC_NAME") & "' >" & "<td>" & dr("ITC_BATCHNO") & "</td><td>" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "</td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), decimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & dr("SUC_NAME") & "</td></tr>")
+                    StrSql.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & dr("ITN_PRATE") & "' data-batchno='" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "' data-expirydate='" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "' data-sucode='" & HttpUtility.HtmlEncode(dr("SU_CODE")) & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "' data-docno='" & HttpUtility.HtmlEncode(dr("ITC_DOCNO")) & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & HttpUtility.HtmlEncode(dr("ITC_SLNO")) & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "' data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & HttpUtility.HtmlEncode(dr("TX_CODE")) & "' data-barcode='" & HttpUtility.HtmlEncode(dr("PDN_BARCODE")) & "' data-taxdesc='" & HttpUtility.HtmlEncode(dr("TXC_DESC")) & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "' >" & "<td>" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "</td><td>" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "</td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), decimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "</td></tr>")
                     i = i + 1
                 Next
             Else
@@ -127,7 +128,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                 sh.AppendLine("<Ul>")
             End If
             For Each dr In dt.Rows
-                sh.AppendLine("<li><a style=;width:80%; float:left;padding:3px;' href='javascript:void(0)' onclick=""javascript:SelectManufacturer('" + HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("MFC_DESC").ToString)) + "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("MF_CODE").ToString)) & "' );"">" & HighlightWord(dr("MFC_DESC").ToString, Word) & "</a><div class=""Clear""></div> " & " </li>")
+                sh.AppendLine("<li><a style='width:80%; float:left;padding:3px;' href='javascript:void(0)' onclick=""javascript:SelectManufacturer('" + HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("MFC_DESC").ToString)) + "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("MF_CODE").ToString)) & "' );"">" & HighlightWord(dr("MFC_DESC").ToString, Word) & "</a><div class=""Clear""></div> " & " </li>")
             Next
             If dt.Rows.Count > 0 Then
                 sh.AppendLine("</Ul>")
@@ -139,6 +140,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             Dim objGen As New GenFunction
             sh.AppendLine("<Ul >Error ")
             sh.AppendLine("</Ul>")
+            Response.Write(sh.ToString())
             objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
@@ -167,6 +169,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             Dim objGen As New GenFunction
             sh.AppendLine("<Ul >Error ")
             sh.AppendLine("</Ul>")
+            Response.Write(sh.ToString())
             objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub

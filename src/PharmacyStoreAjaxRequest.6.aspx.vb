@@ -29,11 +29,11 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             strHTML.AppendLine("    <thead>")
             strHTML.AppendLine("<tr>")
             If Min = 1 And Max = 1 Then
-                strHTML.AppendLine("<td  colspan='7' style='text-align:center'> <b>RE-ORDER LEVEL REPORT FOR " & Session("CounterName") & "</b></td>")
+                strHTML.AppendLine("<td  colspan='7' style='text-align:center'> <b>RE-ORDER LEVEL REPORT FOR " & HttpUtility.HtmlEncode(Session("CounterName")) & "</b></td>")
             ElseIf Min = 1 And Max = 0 Then
-                strHTML.AppendLine("<td  colspan='7' style='text-align:center'> <b>MINIMUM RE-ORDER LEVEL REPORT FOR " & Session("CounterName") & "</b></td>")
+                strHTML.AppendLine("<td  colspan='7' style='text-align:center'> <b>MINIMUM RE-ORDER LEVEL REPORT FOR " & HttpUtility.HtmlEncode(Session("CounterName")) & "</b></td>")
             ElseIf Min = 0 And Max = 1 Then
-                strHTML.AppendLine("<td  colspan='7' style='text-align:center'> <b>MAXIMUM RE-ORDER LEVEL REPORT FOR " & Session("CounterName") & "</b></td>")
+                strHTML.AppendLine("<td  colspan='7' style='text-align:center'> <b>MAXIMUM RE-ORDER LEVEL REPORT FOR " & HttpUtility.HtmlEncode(Session("CounterName")) & "</b></td>")
             End If
 
             strHTML.AppendLine("</tr>")
@@ -63,15 +63,15 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                 result = dtReorderList.Select("MCC_DESC = '" & dr.Item("MCC_DESC").ToString().Replace("'", "''") & "'")
 
                 strHTML.AppendLine("<tr>")
-                strHTML.AppendLine("<td  class='TAL' colspan='7'> Category : <b>" & dr.Item("MCC_DESC") & "</b></td>")
+                strHTML.AppendLine("<td  class='TAL' colspan='7'> Category : <b>" & HttpUtility.HtmlEncode(dr.Item("MCC_DESC")) & "</b></td>")
                 strHTML.AppendLine("</tr>")
                 For Each dRow As DataRow In result
                     SlNo += 1
                     strHTML.AppendLine("<tr>")
                     strHTML.AppendLine("<td>" & SlNo & "</td>")
-                    strHTML.AppendLine("<td>" & dRow.Item("ITC_DESC") & "</td>")
-                    strHTML.AppendLine("<td>" & dRow.Item("ITC_ALIAS") & "</td>")
-                    strHTML.AppendLine("<td>" & dRow.Item("MFC_DESC") & "</td>")
+                    strHTML.AppendLine("<td>" & HttpUtility.HtmlEncode(dRow.Item("ITC_DESC")) & "</td>")
+                    strHTML.AppendLine("<td>" & HttpUtility.HtmlEncode(dRow.Item("ITC_ALIAS")) & "</td>")
+                    strHTML.AppendLine("<td>" & HttpUtility.HtmlEncode(dRow.Item("MFC_DESC")) & "</td>")
                     If Min = 1 Then
                         strHTML.AppendLine("<td align='right'> " & dRow.Item("ITN_REMinLVL") & "</td>")
                     End If
@@ -115,9 +115,9 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
 
                     strscript.AppendLine("<ul>")
                     For Each drMc As DataRow In dtMdcat.Rows
-                        strscript.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectCategory('" & drMc("MCC_ALIAS").ToString.Replace("'", "\'") & "','" & drMc("MC_CODE") & "');"">" & HighlightWord(drMc("MCC_ALIAS").ToString, Word) & "</a></li>")
+                        strscript.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectCategory('" & JsArg(drMc("MCC_ALIAS")) & "','" & JsArg(drMc("MC_CODE")) & "');"">" & HighlightWord(drMc("MCC_ALIAS").ToString, Word) & "</a></li>")
                     Next
-                    strscript.AppendLine("<ul>")
+                    strscript.AppendLine("</ul>")
                 Case "MED"
                     If McCode.Trim.Length > 0 Then
                         drSearchResults = dtMedicine.Select("[MC_CODE]='" & McCode.ToString.Replace("'", "''") & "'")
@@ -127,9 +127,9 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
 
                     strscript.AppendLine("<ul>")
                     For Each drMed As DataRow In drSearchResults
-                        strscript.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectMedicine('" & drMed("ITC_DESC").ToString.Replace("'", "\'") & "','" & Server.UrlEncode(drMed("IT_CODE")) & "', '" & drMed("MCC_ALIAS") & "','" & drMed("MC_CODE") & "','" & drMed("ITN_QTY") & "','" & drMed("MCC_STOCKABLE") & "','" & drMed("MCC_BATCHRQD") & "' );"">" & HighlightWord(drMed("ITC_DESC").ToString & "(" & drMed("ITC_ALIAS") & ")", Word) & "</a><i>" & drMed("MCC_ALIAS").ToString & "</i> <i style=""padding-left:10px; float:right""> " & drMed("ITN_QTY").ToString & "</i><div class=""Clear""></div> </li>")
+                        strscript.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectMedicine('" & JsArg(drMed("ITC_DESC")) & "','" & JsArg(Server.UrlEncode(drMed("IT_CODE"))) & "', '" & JsArg(drMed("MCC_ALIAS")) & "','" & JsArg(drMed("MC_CODE")) & "','" & drMed("ITN_QTY") & "','" & drMed("MCC_STOCKABLE") & "','" & drMed("MCC_BATCHRQD") & "' );"">" & HighlightWord(drMed("ITC_DESC").ToString & "(" & drMed("ITC_ALIAS") & ")", Word) & "</a><i>" & HttpUtility.HtmlEncode(drMed("MCC_ALIAS").ToString) & "</i> <i style=""padding-left:10px; float:right""> " & drMed("ITN_QTY").ToString & "</i><div class=""Clear""></div> </li>")
                     Next
-                    strscript.AppendLine("<ul>")
+                    strscript.AppendLine("</ul>")
             End Select
 
             Response.Write(strscript.ToString)
@@ -163,17 +163,18 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                     For Each drs As DataRow In dtMedBatchDetail.Rows
                         rat = If(IsDBNull(drs("ITN_PRATE")) = True, 0, drs("ITN_PRATE"))
                         expdt = If(IsDBNull(drs("ITD_EXPDATE")) = False, objGenFun.GetDateString(drs("ITD_EXPDATE"), "dd/MM/yyyy"), "")
-                        strLIst.AppendLine("<tr class='trclass'" & "tabindex='" & cnt & "'" & " onclick='SetBatchItems(this)'" & " data-rate='" & rat & "'" & " data-mccbatchrqd='" & drs("mcc_batchrqd") & "'" & " data-sucode='" & drs("SU_CODE") & "'" & " data-qty='" & drs("ITN_QTY") & "'" & " data-doctype='" & drs("ITC_DOCTYPE") & "'" & " data-docno='" & drs("ITC_DOCNO") & "'" & " data-docdate='" & If(IsDBNull(drs("ITD_DOCDT")) = True, "", New GenFunction().GetDateString(drs("ITD_DOCDT"), "dd/MM/yyyy")) & "'" & " data-itcslno='" & drs("ITC_SLNO") & "'" & " data-prate='" & drs("ITN_PRATE") & "'" & " data-purtype='" & drs("ITC_PURTYPE") & "'" & " data-mrptype='" & drs("ITC_MRPTYPE") & "'" & " data-mrp='" & drs("ITN_MRP") & "'" & " data-itnstrip='" & drs("ITN_STRIP") & "'" & " data-itnbox='" & drs("ITN_PACK") & "'" & " data-txcode='" & drs("TX_CODE") & "'" & " data-barcode='" & drs("PDN_BARCODE") & "'" & " data-salper='" & drs("TXN_SALPER") & "'" & " data-batch='" & drs("ITC_BATCHNO") & "'" & " data-ExpDate='" & expdt & "'" & " >")
+                        strLIst.AppendLine("<tr class='trclass'" & "tabindex='" & cnt & "'" & " onclick='SetBatchItems(this)'" & " data-rate='" & rat & "'" & " data-mccbatchrqd='" & drs("mcc_batchrqd") & "'" & " data-sucode='" & HttpUtility.HtmlEncode(drs("SU_CODE")) & "'" & " data-qty='" & drs("ITN_QTY") & "'" & " data-doctype='" & drs("ITC_DOCTYPE") & "'" & " data-docno='" & HttpUtility.HtmlEncode(drs("ITC_DOCNO")) & "'" & " data-docdate='" & If(IsDBNull(drs("ITD_DOCDT")) = True, "", New GenFunction().GetDateString(drs("ITD_DOCDT"), "dd/MM/yyyy")) & "'" & " data-itcslno='" & HttpUtility.HtmlEncode(drs("ITC_SLNO")) & "'" & " data-prate='" & drs("ITN_PRATE") & "'" & " data-purtype='" & drs("ITC_PURTYPE") & "'" & " data-mrptype='" & drs("ITC_MRPTYPE") & "'" & " data-mrp='" & drs("ITN_MRP") & "'" & " data-itnstrip='" & drs("ITN_STRIP") & "'" & " data-itnbox='" & drs("ITN_PACK") & "'" & " data-txcode='" & HttpUtility.HtmlEncode(drs("TX_CODE")) & "'" & " data-barcode='" & HttpUtility.HtmlEncode(drs("PDN_BARCODE")) & "'" & " data-salper='" & drs("TXN_SALPER") & "'" & " data-batch='" & HttpUtility.HtmlEncode(drs("ITC_BATCHNO")) & "'" & " data-ExpDate='" & expdt & "'" & " >")
                         If drs("mcc_batchrqd") = "N" Then
                             strLIst.AppendLine("<td>" & "No batch" & "</td>" & "<td>" & expdt & "</td>" & "<td>" & drs("ITN_QTY") & "</td></tr>")
                         Else
-                            strLIst.AppendLine("<td>" & drs("ITC_BATCHNO") & "</td>" & "<td>" & expdt & "</td>" & "<td>" & drs("ITN_QTY") & "</td></tr>")
+                            strLIst.AppendLine("<td>" & HttpUtility.HtmlEncode(drs("ITC_BATCHNO")) & "</td>" & "<td>" & expdt & "</td>" & "<td>" & drs("ITN_QTY") & "</td></tr>")
                         End If
                         cnt += 1
                     Next
                 Else
                     strLIst.AppendLine("<tr id='spnError'><td colspan='5'><b> No Data Found </b></td></tr>")
                 End If
+                strLIst.AppendLine("</tbody></table>")
                 strLIst.AppendLine("</div>")
             End If
             Response.Write(strLIst.ToString)

@@ -43,7 +43,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each dtr In dt.Rows
-                sb.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""" & "javascript:SelectMedicine('" & dtr("ITC_DESC").ToString().Replace("'", "\'") & "','" & Server.UrlEncode(dtr("IT_CODE")) & "', '" & dtr("ITC_ALIAS") & "', '" & dtr("MCC_ALIAS") & "','" & dtr("MC_CODE") & "','" & FormatNumber(dtr("ITN_QOH"), DecVal, , , TriState.False) & "','" & dtr("itc_purtype") & "','" & dtr("itn_lprate") & "','" & dtr("ITN_ORIGINALMRP") & "','" & dtr("UNC_ALIAS") & "','" & dtr("UN_CODE") & "','' ,'" & dtr("itc_fretype") & "','" & dtr("MCC_STOCKABLE") & "','" & dtr("MCC_BATCHRQD") & "','" & dtr("ITN_STRIP") & "','" & dtr("ITN_PACK") & "','" & dtr("BoxQty") & "' );" & """>" & Regex.Replace(dtr("ITC_DESC") & "(" & dtr("ITC_ALIAS").ToString() & ")", Word.Replace(".", "\."), HighlightReplacement(Word), RegexOptions.IgnoreCase) & "</a><i>" & dtr("MCC_ALIAS").ToString() & "</i> <i style=""padding-left:10px; float:right""> " & FormatNumber(dtr("ITN_QOH"), DecVal, , , TriState.False).ToString() & "</i><div class=""Clear""></div> </li>")
+                sb.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""" & "javascript:SelectMedicine('" & JsArg(dtr("ITC_DESC")) & "','" & JsArg(Server.UrlEncode(dtr("IT_CODE"))) & "', '" & JsArg(dtr("ITC_ALIAS")) & "', '" & JsArg(dtr("MCC_ALIAS")) & "','" & JsArg(dtr("MC_CODE")) & "','" & FormatNumber(dtr("ITN_QOH"), DecVal, , , TriState.False) & "','" & dtr("itc_purtype") & "','" & dtr("itn_lprate") & "','" & dtr("ITN_ORIGINALMRP") & "','" & JsArg(dtr("UNC_ALIAS")) & "','" & JsArg(dtr("UN_CODE")) & "','' ,'" & dtr("itc_fretype") & "','" & dtr("MCC_STOCKABLE") & "','" & dtr("MCC_BATCHRQD") & "','" & dtr("ITN_STRIP") & "','" & dtr("ITN_PACK") & "','" & dtr("BoxQty") & "' );" & """>" & HighlightWord(dtr("ITC_DESC") & "(" & dtr("ITC_ALIAS").ToString() & ")", Word) & "</a><i>" & HttpUtility.HtmlEncode(dtr("MCC_ALIAS").ToString()) & "</i> <i style=""padding-left:10px; float:right""> " & FormatNumber(dtr("ITN_QOH"), DecVal, , , TriState.False).ToString() & "</i><div class=""Clear""></div> </li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -76,7 +76,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             If (dt.Rows.Count > 0 And Not IsNothing(dt)) Then
                 sb.AppendLine("<Ul>")
                 For Each dtr In dt.Rows
-                    sb.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""" & "javascript:SelectMedicine('" & dtr("ITC_DESC").ToString().Replace("'", "\'") & "','" & Server.UrlEncode(dtr("IT_CODE")) & "', '" & dtr("ITC_ALIAS") & "', '" & dtr("MCC_ALIAS") & "','" & dtr("MC_CODE") & "','" & FormatNumber(dtr("ITN_QOH"), 0, , , TriState.False) & "','" & dtr("itc_purtype") & "','" & dtr("itn_lprate") & "','" & dtr("ITN_ORIGINALMRP") & "','" & dtr("UNC_ALIAS") & "','" & dtr("UN_CODE") & "','' ,'" & dtr("itc_fretype") & "','" & dtr("MCC_STOCKABLE") & "','" & dtr("MCC_BATCHRQD") & "','" & dtr("ITN_STRIP") & "','" & dtr("ITN_PACK") & "','" & dtr("BoxQty") & "','" & HttpUtility.JavaScriptStringEncode(sid) & "' );" & """>" & Regex.Replace(dtr("ITC_DESC") & "(" & dtr("ITC_ALIAS").ToString() & ")", Word.Replace(".", "\."), HighlightReplacement(Word), RegexOptions.IgnoreCase) & "</a><i>" & dtr("MCC_ALIAS").ToString() & "</i> <i style=""padding-left:10px; float:right""> " & FormatNumber(dtr("ITN_QOH"), 0, , , TriState.False) & "</i><div class=""Clear""></div> </li>")
+                    sb.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""" & "javascript:SelectMedicine('" & JsArg(dtr("ITC_DESC")) & "','" & JsArg(Server.UrlEncode(dtr("IT_CODE"))) & "', '" & JsArg(dtr("ITC_ALIAS")) & "', '" & JsArg(dtr("MCC_ALIAS")) & "','" & JsArg(dtr("MC_CODE")) & "','" & FormatNumber(dtr("ITN_QOH"), 0, , , TriState.False) & "','" & dtr("itc_purtype") & "','" & dtr("itn_lprate") & "','" & dtr("ITN_ORIGINALMRP") & "','" & JsArg(dtr("UNC_ALIAS")) & "','" & JsArg(dtr("UN_CODE")) & "','' ,'" & dtr("itc_fretype") & "','" & dtr("MCC_STOCKABLE") & "','" & dtr("MCC_BATCHRQD") & "','" & dtr("ITN_STRIP") & "','" & dtr("ITN_PACK") & "','" & dtr("BoxQty") & "','" & JsArg(sid) & "' );" & """>" & HighlightWord(dtr("ITC_DESC") & "(" & dtr("ITC_ALIAS").ToString() & ")", Word) & "</a><i>" & HttpUtility.HtmlEncode(dtr("MCC_ALIAS").ToString()) & "</i> <i style=""padding-left:10px; float:right""> " & FormatNumber(dtr("ITN_QOH"), 0, , , TriState.False) & "</i><div class=""Clear""></div> </li>")
                 Next
                 sb.AppendLine("</Ul>")
             Else
@@ -106,12 +106,12 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             If dtResult.Rows.Count > 0 Then
                 sb.AppendLine("<Ul style='white-space: nowrap;'>")
                 For Each dr In dtResult.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""" & "javascript:InsertGroup('" & StrConv(dr("MGC_DESC"), VbStrConv.ProperCase) & "','" & (dr("MG_CODE")) & "');" & """>" & Regex.Replace(IIf(Len(dr("MGC_DESC")) > 50, Left(StrConv(Trim(dr("MGC_DESC")), VbStrConv.ProperCase), 47) & "...", StrConv(Trim(dr("MGC_DESC")), VbStrConv.ProperCase)), word.Replace(".", "\."), HighlightReplacement(word), RegexOptions.IgnoreCase) & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""" & "javascript:InsertGroup('" & JsArg(StrConv(dr("MGC_DESC"), VbStrConv.ProperCase)) & "','" & JsArg(dr("MG_CODE")) & "');" & """>" & HighlightWord(IIf(Len(dr("MGC_DESC")) > 50, Left(StrConv(Trim(dr("MGC_DESC")), VbStrConv.ProperCase), 47) & "...", StrConv(Trim(dr("MGC_DESC")), VbStrConv.ProperCase)), word) & "</a></li>")
                 Next
                 sb.AppendLine("</Ul>")
             Else
                 sb.AppendLine("<Ul>")
-                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 sb.AppendLine("</Ul>")
             End If
             Response.Write(sb.ToString())
@@ -132,12 +132,12 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             If dtResult.Rows.Count > 0 Then
                 sb.AppendLine("<Ul style='white-space: nowrap;'>")
                 For Each dr In dtResult.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""" & "javascript:InsertCategory('" & StrConv(dr("MCC_DESC"), VbStrConv.ProperCase) & "','" & (dr("MC_CODE")) & "');" & """>" & Regex.Replace(IIf(Len(dr("MCC_DESC")) > 50, Left(StrConv(Trim(dr("MCC_DESC")), VbStrConv.ProperCase), 47) & "...", StrConv(Trim(dr("MCC_DESC")), VbStrConv.ProperCase)), word.Replace(".", "\."), HighlightReplacement(word), RegexOptions.IgnoreCase) & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""" & "javascript:InsertCategory('" & JsArg(StrConv(dr("MCC_DESC"), VbStrConv.ProperCase)) & "','" & JsArg(dr("MC_CODE")) & "');" & """>" & HighlightWord(IIf(Len(dr("MCC_DESC")) > 50, Left(StrConv(Trim(dr("MCC_DESC")), VbStrConv.ProperCase), 47) & "...", StrConv(Trim(dr("MCC_DESC")), VbStrConv.ProperCase)), word) & "</a></li>")
                 Next
                 sb.AppendLine("</Ul>")
             Else
                 sb.AppendLine("<Ul>")
-                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 sb.AppendLine("</Ul>")
             End If
             Response.Write(sb.ToString())

@@ -49,7 +49,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                 sBuilder.AppendLine("</Ul>")
             Else
                 sBuilder.AppendLine("<Ul>")
-                sBuilder.AppendLine("<li>" + "<a><span style='color:red'>No Item Found on Selected Store</span></a>" + "<li>")
+                sBuilder.AppendLine("<li>" + "<a><span style='color:red'>No Item Found on Selected Store</span></a>" + "</li>")
                 sBuilder.AppendLine("</Ul>")
             End If
             ' The list is written once, after the loop. A failure on any row therefore sends only
@@ -262,11 +262,10 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
 
             End If
 
-            ' If anything above throws, this write is skipped and the empty Catch leaves the
-            ' response empty.
+            ' If anything above throws, this write is skipped and the Catch writes the error message.
             Response.Write(sBuilder.ToString)
         Catch ex As Exception
-
+            Response.Write(HttpUtility.HtmlEncode(ex.Message))
         Finally
             ' Runs whether or not the query or the markup failed.
             dtEnq.Dispose()
@@ -297,7 +296,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                 sBuilder.AppendLine("</Ul>")
             Else
                 sBuilder.AppendLine("<Ul>")
-                sBuilder.AppendLine("<li>" + "<a><span style='color:red'>No Items Found on Selected Store</span></a>" + "<li>")
+                sBuilder.AppendLine("<li>" + "<a><span style='color:red'>No Items Found on Selected Store</span></a>" + "</li>")
                 sBuilder.AppendLine("</Ul>")
             End If
             ' Written once, after the loop, so a failure on any row sends only the error message.
@@ -333,7 +332,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             ' Matching runs on the raw text, and each slice is encoded on its own. Encoding first
             ' would shift the match indexes and let the word match inside entities such as &amp;.
             result.Append(HttpUtility.HtmlEncode(text.Substring(lastIndex, m.Index - lastIndex)))
-            result.Append("<span style='color:red'>" & HttpUtility.HtmlEncode(sWord) & "</span>")
+            result.Append("<span style='color:red'>" & HttpUtility.HtmlEncode(m.Value) & "</span>")
             ' Matches do not overlap; the next slice starts right after this match.
             lastIndex = m.Index + m.Length
         Next

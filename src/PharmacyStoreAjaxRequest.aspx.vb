@@ -193,7 +193,7 @@ Partial Public Class PharmacyStore_PharmacyStoreAjaxRequest
             If dtbl.Rows.Count > 0 And Not IsNothing(dtbl) Then
                 sb.AppendLine("<Ul>")
                 For Each drw In dtbl.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectStore('" & drw("PSC_DESC").ToString.Replace("'", "\'") & "','" & drw("ST_CODE") & "');"">" & Regex.Replace(drw("PSC_DESC").ToString, word.Replace(".", "\."), "<span style='color:red'>" + word.ToUpper() + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectStore('" & JsArg(drw("PSC_DESC")) & "','" & JsArg(drw("ST_CODE")) & "');"">" & HighlightWord(drw("PSC_DESC").ToString, word) & "</a></li>")
                 Next
                 sb.AppendLine("</Ul>")
             Else
@@ -220,7 +220,7 @@ Partial Public Class PharmacyStore_PharmacyStoreAjaxRequest
         Dim drw As DataRow
         If dtbl.Rows.Count > 0 Then
             For Each drw In dtbl.Rows
-                sb.AppendLine("<option value=" & drw("ST_CODE").ToString & ">" & drw("PSC_DESC").ToString & "</option>")
+                sb.AppendLine("<option value=" & drw("ST_CODE").ToString & ">" & HttpUtility.HtmlEncode(drw("PSC_DESC").ToString) & "</option>")
             Next
         End If
         Response.Write(sb)
@@ -291,9 +291,9 @@ Partial Public Class PharmacyStore_PharmacyStoreAjaxRequest
             sb.AppendLine("<td style='width:5px'></td>")
             sb.AppendLine("<td style='width: 15%;'>" & CDate(drw("PTD_DATE").ToString).ToString("dd/MM/yyyy") & "</td>")
             sb.AppendLine("<td style='width:5px'></td>")
-            sb.AppendLine("<td style='width: 17%;'>" & drw("ITC_DESC") & " <input id='hdnitcode' type='hidden'  data-itcode='" & drw("IT_CODE") & "' class ='noclass' />   </td>")
+            sb.AppendLine("<td style='width: 17%;'>" & HttpUtility.HtmlEncode(drw("ITC_DESC")) & " <input id='hdnitcode' type='hidden'  data-itcode='" & HttpUtility.HtmlEncode(drw("IT_CODE")) & "' class ='noclass' />   </td>")
             sb.AppendLine("<td style='width:5px'></td>")
-            sb.AppendLine("<td>" & drw("ITC_BATCHNO") & " </td>")
+            sb.AppendLine("<td>" & HttpUtility.HtmlEncode(drw("ITC_BATCHNO")) & " </td>")
             sb.AppendLine("<td style='width:5px'></td>")
             sb.AppendLine("<td>" & CDate(drw("ITD_EXPDATE").ToString).ToString("dd/MM/yyyy") & "</td>")
             sb.AppendLine("<td style='width:5px'></td>")
@@ -305,7 +305,11 @@ Partial Public Class PharmacyStore_PharmacyStoreAjaxRequest
                         sb.AppendLine("<td> Pack </td>")
                     Case "S"
                         sb.AppendLine("<td> Strip </td>")
+                    Case Else
+                        sb.AppendLine("<td></td>")
                 End Select
+            Else
+                sb.AppendLine("<td></td>")
             End If
             sb.AppendLine("<td style='width:5px'></td>")
             sb.AppendLine("<td>" & FormatNumber(drw("ITN_MRP"), Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
@@ -377,14 +381,14 @@ Partial Public Class PharmacyStore_PharmacyStoreAjaxRequest
         Dim sb As New StringBuilder
         Dim whereStr As String
         Try
-            whereStr = " OUC_DESC like '%" & Word.ToUpper.Replace("'", "''") & "%' AND OUTLET.OUC_MHCODE = '" + Session("HoCode").ToString.Trim.Replace("'", "''") + "' and rownum <=50 "
+            whereStr = " UPPER(OUC_DESC) like '%" & Word.ToUpper.Replace("'", "''") & "%' AND OUTLET.OUC_MHCODE = '" + Session("HoCode").ToString.Trim.Replace("'", "''") + "' and rownum <=50 "
             dtbl = theIndentPreparationBLL.GetOutlets(whereStr)
             If dtbl.Rows.Count > 0 And Not IsNothing(dtbl) Then
                 sb.AppendLine("<Ul>")
             End If
             Dim drw As DataRow
             For Each drw In dtbl.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectOutlet('" & drw("OUC_DESC").ToString.Replace("'", "\'") & "','" & drw("OU_CODE") & "');"">" & Regex.Replace(drw("OUC_DESC").ToString, Word.Replace(".", "\."), "<span style='color:red'>" + Word + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectOutlet('" & JsArg(drw("OUC_DESC")) & "','" & JsArg(drw("OU_CODE")) & "');"">" & HighlightWord(drw("OUC_DESC").ToString, Word) & "</a></li>")
             Next
             If dtbl.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")

@@ -47,28 +47,28 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                 For Each drItems As DataRow In dtItems.Rows
                     sb.AppendLine("" & _
                                 "<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectMedicine('" & _
-                                    drItems("ITC_DESC").ToString.Replace("'", "\'") & _
-                                    "','" & Server.UrlEncode(drItems("IT_CODE")) & _
-                                    "', '" & drItems("ITC_ALIAS") & _
-                                    "', '" & drItems("MCC_ALIAS") & _
-                                    "','" & drItems("MC_CODE") & _
+                                    JsArg(drItems("ITC_DESC")) & _
+                                    "','" & JsArg(Server.UrlEncode(drItems("IT_CODE"))) & _
+                                    "', '" & JsArg(drItems("ITC_ALIAS")) & _
+                                    "', '" & JsArg(drItems("MCC_ALIAS")) & _
+                                    "','" & JsArg(drItems("MC_CODE")) & _
                                     "','" & drItems("ITN_QOH") & _
                                     "','" & drItems("itc_purtype") & _
                                     "','" & drItems("itn_lprate") & _
                                     "','" & drItems("ITN_ORIGINALMRP") & _
-                                    "','" & drItems("UNC_ALIAS") & _
-                                    "','" & drItems("UN_CODE") & _
-                                    "','" & drItems("MFC_DESC") & _
+                                    "','" & JsArg(drItems("UNC_ALIAS")) & _
+                                    "','" & JsArg(drItems("UN_CODE")) & _
+                                    "','" & JsArg(drItems("MFC_DESC")) & _
                                     "' ,'" & drItems("itc_fretype") & _
                                     "','" & drItems("MCC_STOCKABLE") & _
                                     "','" & drItems("MCC_BATCHRQD") & _
-                                    "','" & drItems("TX_CODE") & _
-                                    "','" & drItems("TXC_DESC") & _
+                                    "','" & JsArg(drItems("TX_CODE")) & _
+                                    "','" & JsArg(drItems("TXC_DESC")) & _
                                     "','" & drItems("ITC_MRPLESS_STOCKVAL") & _
                                     "','" & drItems("TXN_SALPER") & _
                                     "' );"">" & _
-                                    Regex.Replace(drItems("ITC_DESC") & "(" & drItems("ITC_ALIAS").ToString & ")", Word.Replace(".", "\."), "<span style='color:red'>" & Server.HtmlEncode(Word) & "</span>", RegexOptions.IgnoreCase) & _
-                                            "</a><i>" & drItems("MCC_ALIAS").ToString & "</i> <i style=""padding-left:10px; float:right""> " & drItems("ITN_QOH").ToString & _
+                                    HighlightWord(drItems("ITC_DESC") & "(" & drItems("ITC_ALIAS").ToString & ")", Word) & _
+                                            "</a><i>" & HttpUtility.HtmlEncode(drItems("MCC_ALIAS").ToString) & "</i> <i style=""padding-left:10px; float:right""> " & drItems("ITN_QOH").ToString & _
                                         "</i><div class=""Clear""></div> </li>")
                 Next
 
@@ -77,10 +77,10 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                 End If
             Else
                 sb.AppendLine("<Ul>")
-                If dtpharpar.Rows(0)("PSC_SUPP_ITEM") = "S" Then
-                    sb.AppendLine("<li><a><span style='color:red'>No Data Found, Check whether Item mapped based on Item Listing parameter</span></a><li>")
+                If dtpharpar.Rows.Count > 0 AndAlso dtpharpar.Rows(0)("PSC_SUPP_ITEM") = "S" Then
+                    sb.AppendLine("<li><a><span style='color:red'>No Data Found, Check whether Item mapped based on Item Listing parameter</span></a></li>")
                 Else
-                    sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                    sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 End If
                 sb.AppendLine("</Ul>")
             End If
@@ -114,34 +114,34 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             For Each drItems As DataRow In dtItems.Rows
                 sb.AppendLine("" & _
                             "<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectMedicine('" & _
-                                drItems("ITC_DESC").ToString.Replace("'", "\'") & _
-                                "','" & Server.UrlEncode(drItems("IT_CODE")) & _
-                                "', '" & drItems("ITC_ALIAS") & _
-                                "', '" & drItems("MCC_ALIAS") & _
-                                "','" & drItems("MC_CODE") & _
+                                JsArg(drItems("ITC_DESC")) & _
+                                "','" & JsArg(Server.UrlEncode(drItems("IT_CODE"))) & _
+                                "', '" & JsArg(drItems("ITC_ALIAS")) & _
+                                "', '" & JsArg(drItems("MCC_ALIAS")) & _
+                                "','" & JsArg(drItems("MC_CODE")) & _
                                 "','" & drItems("ITN_QOH") & _
                                 "','" & drItems("itc_purtype") & _
                                 "','" & drItems("itn_lprate") & _
                                 "','" & drItems("ITN_ORIGINALMRP") & _
-                                "','" & drItems("UNC_ALIAS") & _
-                                "','" & drItems("UN_CODE") & _
-                                "','" & drItems("MFC_DESC") & _
+                                "','" & JsArg(drItems("UNC_ALIAS")) & _
+                                "','" & JsArg(drItems("UN_CODE")) & _
+                                "','" & JsArg(drItems("MFC_DESC")) & _
                                 "' ,'" & drItems("itc_fretype") & _
                                 "','" & drItems("MCC_STOCKABLE") & _
                                 "','" & drItems("MCC_BATCHRQD") & _
                                 "','" & drItems("ITN_CGSTPER") & _
                                "','" & drItems("ITN_SGSTPER") & _
-                                               "','" & drItems("TXC_DESC") & _
-                                                                               "','" & drItems("TX_CODE") & _
+                                               "','" & JsArg(drItems("TXC_DESC")) & _
+                                                                               "','" & JsArg(drItems("TX_CODE")) & _
                                "','" & drItems("TXC_FREEQTYTAX") & _
                                "','" & drItems("TXN_MRPPER") & _
                                 "','" & drItems("TXN_PURPER") & _
                                 "', '" & drItems("TXN_SALPER") & _
                                 "', '" & drItems("MCN_CESSPER") & _
                                 "');"">" & _
-                                Regex.Replace(drItems("ITC_DESC").ToString, Word.Replace(".", "\."), "<span style='color:red'>" & Server.HtmlEncode(Word) & "</span>", RegexOptions.IgnoreCase) & _
-                                " &nbsp;  (" & Regex.Replace(drItems("ITC_ALIAS").ToString, Word.Replace(".", "\."), "<span style='color:red'>" & Server.HtmlEncode(Word) & "</span>", RegexOptions.IgnoreCase) & _
-                        ") </a><i>" & drItems("MCC_ALIAS").ToString & "</i> <i style=""padding-left:10px; float:right""> " & drItems("ITN_QOH").ToString & _
+                                HighlightWord(drItems("ITC_DESC").ToString, Word) & _
+                                " &nbsp;  (" & HighlightWord(drItems("ITC_ALIAS").ToString, Word) & _
+                        ") </a><i>" & HttpUtility.HtmlEncode(drItems("MCC_ALIAS").ToString) & "</i> <i style=""padding-left:10px; float:right""> " & drItems("ITN_QOH").ToString & _
                     "</i><div class=""Clear""></div> </li>")
 
             Next
@@ -182,15 +182,15 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             For Each drItems As DataRow In dtItems.Rows
                 sb.AppendLine("" & _
                             "<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectTax('" & _
-                                drItems("TXC_DESC").ToString.Replace("'", "\'") & _
-                                "','" & drItems("TX_CODE") & _
+                                JsArg(drItems("TXC_DESC")) & _
+                                "','" & JsArg(drItems("TX_CODE")) & _
                                 "','" & drItems("TXC_FREEQTYTAX") & _
                                 "','" & drItems("txn_mrpper") & _
                               "','" & drItems("txn_purper") & _
                                  "','" & drItems("TXN_SALPER") & _
                                  "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(sIndex)) & _
                                 "' );"">" & _
-                                Regex.Replace(drItems("TXC_DESC").ToString, Word.Replace(".", "\."), "<span style='color:red'>" & Server.HtmlEncode(Word) & "</span>", RegexOptions.IgnoreCase) & _
+                                HighlightWord(drItems("TXC_DESC").ToString, Word) & _
                         "</a><div class=""Clear""></div> </li>")
             Next
 
@@ -203,6 +203,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             Dim gen As New GenFunction
             sb.AppendLine("<Ul >Error ")
             sb.AppendLine("</Ul>")
+            Response.Write(sb.ToString)
             gen.AddToLogFile("Method : " & MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub

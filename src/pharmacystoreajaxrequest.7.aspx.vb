@@ -35,7 +35,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             End If
             Dim dr As DataRow
             For Each dr In dt.Rows
-                sb.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectMedicine('" + dr("ITC_DESC").ToString.Replace("'", "\'") & "','" & Server.UrlEncode(dr("IT_CODE")) & "', '" & dr("ITC_ALIAS") & "', '" & dr("MCC_ALIAS") & "','" & dr("MC_CODE") & "','" & dr("ITN_QOH") & "','" & dr("itc_purtype") & "','" & dr("itn_lprate") & "','" & dr("ITN_ORIGINALMRP") & "','" & dr("UNC_ALIAS") & "','" & dr("UN_CODE") & "','" & dr("MFC_DESC") & "' ,'" & dr("itc_fretype") & "','" & dr("MCC_STOCKABLE") & "','" & dr("MCC_BATCHRQD") & "' );"">" & HighlightWord(dr("ITC_DESC").ToString, Word) & "</a><i>" & dr("MCC_ALIAS").ToString & "</i> <i style=""padding-left:10px; float:right""> " & dr("ITN_QOH").ToString & "</i><div class=""Clear""></div> </li>")
+                sb.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectMedicine('" + JsArg(dr("ITC_DESC")) & "','" & JsArg(Server.UrlEncode(dr("IT_CODE"))) & "', '" & JsArg(dr("ITC_ALIAS")) & "', '" & JsArg(dr("MCC_ALIAS")) & "','" & JsArg(dr("MC_CODE")) & "','" & dr("ITN_QOH") & "','" & dr("itc_purtype") & "','" & dr("itn_lprate") & "','" & dr("ITN_ORIGINALMRP") & "','" & JsArg(dr("UNC_ALIAS")) & "','" & JsArg(dr("UN_CODE")) & "','" & JsArg(dr("MFC_DESC")) & "' ,'" & dr("itc_fretype") & "','" & dr("MCC_STOCKABLE") & "','" & dr("MCC_BATCHRQD") & "' );"">" & HighlightWord(dr("ITC_DESC").ToString, Word) & "</a><i>" & System.Web.HttpUtility.HtmlEncode(dr("MCC_ALIAS").ToString) & "</i> <i style=""padding-left:10px; float:right""> " & dr("ITN_QOH").ToString & "</i><div class=""Clear""></div> </li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -61,7 +61,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             sb.AppendLine("<ul>")
             Dim dr As DataRow
             For Each dr In dt.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectCategory('" + dr("MCC_DESC").ToString.Replace("'", "\'") & "','" & dr("MC_CODE") & "');"">" & HighlightWord(dr("MCC_DESC").ToString, Word) & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectCategory('" + JsArg(dr("MCC_DESC")) & "','" & JsArg(dr("MC_CODE")) & "');"">" & HighlightWord(dr("MCC_DESC").ToString, Word) & "</a></li>")
             Next
             sb.AppendLine("</ul>")
             Response.Write(sb.ToString())
@@ -92,7 +92,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             End If
             Dim dr As DataRow
             For Each dr In dt.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertMedicine('" & dr("ITC_DESC").ToString.Replace("'", "\'") & "','" & Server.UrlEncode(dr("IT_CODE")) & "');"">" & HighlightWord(dr("ITC_DESC").ToString, Word) & "&nbsp; ( " & HighlightWord(dr("ITC_ALIAS").ToString, Word) & ") </a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertMedicine('" & JsArg(dr("ITC_DESC")) & "','" & JsArg(Server.UrlEncode(dr("IT_CODE"))) & "');"">" & HighlightWord(dr("ITC_DESC").ToString, Word) & "&nbsp; ( " & HighlightWord(dr("ITC_ALIAS").ToString, Word) & ") </a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -122,7 +122,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             End If
             Dim dr As DataRow
             For Each dr In dt.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertMedicineCode('" & dr("ITC_ALIAS").ToString.Replace("'", "\'") & "','" & Server.UrlEncode(dr("IT_CODE")) & "');"">" & HighlightWord(dr("ITC_ALIAS").ToString, Word) & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertMedicineCode('" & JsArg(dr("ITC_ALIAS")) & "','" & JsArg(Server.UrlEncode(dr("IT_CODE"))) & "');"">" & HighlightWord(dr("ITC_ALIAS").ToString, Word) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -148,7 +148,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sb.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SetClinic('" + dr("MHC_DESC").ToString.Replace("'", "\'") & "','" & dr("MH_CODE") & "' );"">" & HighlightWord(dr("MHC_DESC").ToString, Word) & "</a><div class=""Clear""></div> </li>")
+                sb.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SetClinic('" + JsArg(dr("MHC_DESC")) & "','" & JsArg(dr("MH_CODE")) & "' );"">" & HighlightWord(dr("MHC_DESC").ToString, Word) & "</a><div class=""Clear""></div> </li>")
             Next
 
             If dt.Rows.Count > 0 Then
@@ -180,7 +180,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             End If
             Dim dr As DataRow
             For Each dr In dt.Rows
-                sb.AppendLine("<li><a style=""width:15%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectMedicineCode('" + dr("ITC_DESC").ToString.Replace("'", "\'") & "','" & Server.UrlEncode(dr("IT_CODE")) & "', '" & dr("ITC_ALIAS") & "', '" & dr("MCC_ALIAS") & "','" & dr("MC_CODE") & "','" & dr("ITN_QOH") & "','" & dr("itc_purtype") & "','" & dr("itn_lprate") & "','" & dr("ITN_ORIGINALMRP") & "','" & dr("UNC_ALIAS") & "','" & dr("UN_CODE") & "','" & dr("MFC_DESC") & "' ,'" & dr("itc_fretype") & "','" & dr("MCC_STOCKABLE") & "','" & dr("MCC_BATCHRQD") & "','" & dr("ITN_STRIP") & "','" & dr("ITN_PACK") & "','" & dr("BoxQty") & "','" & dr("ITN_CGSTPER") & "','" & dr("ITN_SGSTPER") & "','" & dr("MCN_CESSPER") & "' );"">" & HighlightWord(dr("ITC_ALIAS").ToString, Word) & "</a><i>" & dr("ITC_DESC").ToString & "</i> <i style=""padding-left:10px; float:right""> " & dr("ITN_QOH").ToString & "</i><div class=""Clear""></div> </li>")
+                sb.AppendLine("<li><a style=""width:15%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectMedicineCode('" + JsArg(dr("ITC_DESC")) & "','" & JsArg(Server.UrlEncode(dr("IT_CODE"))) & "', '" & JsArg(dr("ITC_ALIAS")) & "', '" & JsArg(dr("MCC_ALIAS")) & "','" & JsArg(dr("MC_CODE")) & "','" & dr("ITN_QOH") & "','" & dr("itc_purtype") & "','" & dr("itn_lprate") & "','" & dr("ITN_ORIGINALMRP") & "','" & JsArg(dr("UNC_ALIAS")) & "','" & JsArg(dr("UN_CODE")) & "','" & JsArg(dr("MFC_DESC")) & "' ,'" & dr("itc_fretype") & "','" & dr("MCC_STOCKABLE") & "','" & dr("MCC_BATCHRQD") & "','" & dr("ITN_STRIP") & "','" & dr("ITN_PACK") & "','" & dr("BoxQty") & "','" & dr("ITN_CGSTPER") & "','" & dr("ITN_SGSTPER") & "','" & dr("MCN_CESSPER") & "' );"">" & HighlightWord(dr("ITC_ALIAS").ToString, Word) & "</a><i>" & System.Web.HttpUtility.HtmlEncode(dr("ITC_DESC").ToString) & "</i> <i style=""padding-left:10px; float:right""> " & dr("ITN_QOH").ToString & "</i><div class=""Clear""></div> </li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -216,13 +216,13 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                 sb.AppendLine("<Ul style='white-space: nowrap;'>")
 
                 For Each dr As DataRow In dtFound.Rows
-                    sb.AppendLine("<li title='" + StrConv(dr("CHC_DESC"), vbProperCase) & "'><a href='javascript:void(0)' onclick=""javascript:InsertCharges('" + StrConv(dr("CHC_DESC"), vbProperCase) & "','" & dr("CH_CODE") & "','" & dr("CHC_ALIAS") & "','" & dr("CHN_PER") & "','" & dr("CHC_TYPE") & "','" & dr("TYPENAME") & "','" & System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(id.Trim)) & "');"">" & HighlightWord(IIf(Len(dr("CHC_DESC")) > 50, Left(StrConv(Trim(dr("CHC_DESC")), vbProperCase), 47) & "...", StrConv(Trim(dr("CHC_DESC")), vbProperCase)), word) & "</a></li>")
+                    sb.AppendLine("<li title='" + System.Web.HttpUtility.HtmlEncode(StrConv(dr("CHC_DESC"), vbProperCase)) & "'><a href='javascript:void(0)' onclick=""javascript:InsertCharges('" + JsArg(StrConv(dr("CHC_DESC"), vbProperCase)) & "','" & JsArg(dr("CH_CODE")) & "','" & JsArg(dr("CHC_ALIAS")) & "','" & dr("CHN_PER") & "','" & JsArg(dr("CHC_TYPE")) & "','" & JsArg(dr("TYPENAME")) & "','" & System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(id.Trim)) & "');"">" & HighlightWord(IIf(Len(dr("CHC_DESC")) > 50, Left(StrConv(Trim(dr("CHC_DESC")), vbProperCase), 47) & "...", StrConv(Trim(dr("CHC_DESC")), vbProperCase)), word) & "</a></li>")
                 Next
 
                 sb.AppendLine("</Ul>")
             Else
                 sb.AppendLine("<Ul>")
-                sb.AppendLine("<li><a><span style='color:red'>" & "No Data Found" & "</span></a><li>")
+                sb.AppendLine("<li><a><span style='color:red'>" & "No Data Found" & "</span></a></li>")
                 sb.AppendLine("</Ul>")
             End If
 

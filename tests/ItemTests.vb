@@ -6,7 +6,7 @@ Public Class ItemTests
     Public Sub INPN_GetMedicineGivesTheStockFigures()
         Dim answer As String = New Page().Ask("INPN_GetMedicine", "stcode", "S1", "Word", "para")
         ' unit, store batch stock, outlet stock, sold, last purchase rate, all stores, re-order level
-        Assert.Contains("SelectMedicine('PARACETAMOL 500 TAB','IT1','TABLET','100.00','18.00','10.00','10.00','140.00','50.00');"">" & Mark & "para</span>CETAMOL", answer)
+        Assert.Contains("SelectMedicine('PARACETAMOL 500 TAB','IT1','TABLET','100.00','18.00','10.00','10.00','140.00','50.00');"">" & Mark & "PARA</span>CETAMOL", answer)
         Assert.Contains("<i>TAB</i> <i style=""padding-left:10px; float:right""> 100.00</i>", answer)
         Assert.DoesNotContain("CALPOL", answer)
     End Sub
@@ -32,7 +32,7 @@ Public Class ItemTests
     <Fact>
     Public Sub INPN_GetPurchaseorderMedicineDetailsCodeGivesTheBoxQuantity()
         Dim answer As String = New Page().Ask("INPN_GetPurchaseorderMedicineDetailsCode", "Word", "cal", "stcode", "S1", "SuCode", "")
-        Assert.Contains("SelectMedicineCode('CALPOL 650 TAB','IT2', 'CAL650', 'TAB','MC1','20.00','P','15.00','30.00','TAB','UN1','SUN PHARMA' ,'N','Y','Y','15','2','30','2.50','2.50','0.00' );"">" & Mark & "cal</span>650", answer)
+        Assert.Contains("SelectMedicineCode('CALPOL 650 TAB','IT2', 'CAL650', 'TAB','MC1','20.00','P','15.00','30.00','TAB','UN1','SUN PHARMA' ,'N','Y','Y','15','2','30','2.50','2.50','0.00' );"">" & Mark & "CAL</span>650", answer)
         Assert.DoesNotContain("PCM500", answer)
     End Sub
 
@@ -77,14 +77,14 @@ Public Class ItemTests
     <Fact>
     Public Sub GetItemforCommonSearch()
         Dim answer As String = New Page().Ask("GetItemforCommonSearch", "Word", "amx", "stcode", "S1")
-        Assert.Contains("InsertMedicine('AMOXYCILLIN 250 CAP','IT3');"">AMOXYCILLIN 250 CAP&nbsp; ( " & Mark & "amx</span>250)", answer)
+        Assert.Contains("InsertMedicine('AMOXYCILLIN 250 CAP','IT3');"">AMOXYCILLIN 250 CAP&nbsp; ( " & Mark & "AMX</span>250)", answer)
         Assert.DoesNotContain("PARACETAMOL", answer)
     End Sub
 
     <Fact>
     Public Sub GetItemCodeforCommonSearch()
         Dim answer As String = New Page().Ask("GetItemCodeforCommonSearch", "Word", "pcm", "stcode", "S1")
-        Assert.Contains("InsertMedicineCode('PCM500','IT1');"">" & Mark & "pcm</span>500", answer)
+        Assert.Contains("InsertMedicineCode('PCM500','IT1');"">" & Mark & "PCM</span>500", answer)
         Assert.DoesNotContain("CAL650", answer)
     End Sub
 End Class

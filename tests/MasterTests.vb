@@ -5,7 +5,7 @@ Public Class MasterTests
     <Fact>
     Public Sub INPN_GetSupplierListsSuppliersWithCurrencyAndGst()
         Dim answer As String = New Page().Ask("INPN_GetSupplier", "Word", "acme", "Ctrl", "c1", "GST", "Y")
-        Assert.Contains("SelectSupplier('ACME PHARMA','SU1','c1','RUPEE','INR','7 DAYS','1.0000','N','29ABCDE1234F1Z5');"">" & Mark & "acme</span> PHARMA", answer)
+        Assert.Contains("SelectSupplier('ACME PHARMA','SU1','c1','RUPEE','INR','7 DAYS','1.0000','N','29ABCDE1234F1Z5');"">" & Mark & "ACME</span> PHARMA", answer)
         Assert.DoesNotContain("GLOBAL MEDS", answer)
     End Sub
 
@@ -19,35 +19,35 @@ Public Class MasterTests
     <Fact>
     Public Sub INAU_GetSupplier()
         Dim answer As String = New Page().Ask("INAU_GetSupplier", "Word", "glo", "id", "s1")
-        Assert.Contains("SelectSupplier('GLOBAL MEDS','SU2','s1');"">" & Mark & "glo</span>BAL MEDS", answer)
+        Assert.Contains("SelectSupplier('GLOBAL MEDS','SU2','s1');"">" & Mark & "GLO</span>BAL MEDS", answer)
         Assert.DoesNotContain("ACME", answer)
     End Sub
 
     <Fact>
     Public Sub INAU_GetAuthority()
         Dim answer As String = New Page().Ask("INAU_GetAuthority", "Word", "chief", "id", "a1")
-        Assert.Contains("SelectAuthority('CHIEF PHARMACIST','DA1','a1');"">" & Mark & "chief</span> PHARMACIST", answer)
+        Assert.Contains("SelectAuthority('CHIEF PHARMACIST','DA1','a1');"">" & Mark & "CHIEF</span> PHARMACIST", answer)
         Assert.DoesNotContain("DIRECTOR", answer)
     End Sub
 
     <Fact>
     Public Sub PO_GetTax()
         Dim answer As String = New Page().Ask("PO_GetTax", "Word", "5 per", "sIndex", "3")
-        Assert.Contains("SelectTax('GST 5 PERCENT','TX2','Y','5.00','5.00','5.00','3' );"">GST " & Mark & "5 per</span>CENT", answer)
+        Assert.Contains("SelectTax('GST 5 PERCENT','TX2','Y','5.00','5.00','5.00','3' );"">GST " & Mark & "5 PER</span>CENT", answer)
         Assert.DoesNotContain("GST 12", answer)
     End Sub
 
     <Fact>
     Public Sub PO_Manufacturer()
         Dim answer As String = New Page().Ask("PO_Manufacturer", "Word", "cipla")
-        Assert.Contains("SelectManufacturer('CIPLA LTD','MF1' );"">" & Mark & "cipla</span> LTD", answer)
+        Assert.Contains("SelectManufacturer('CIPLA LTD','MF1' );"">" & Mark & "CIPLA</span> LTD", answer)
         Assert.DoesNotContain("SUN PHARMA", answer)
     End Sub
 
     <Fact>
     Public Sub PO_Delivery()
         Dim answer As String = New Page().Ask("PO_Delivery", "Word", "door")
-        Assert.Contains("SelectDelivery('DOOR DELIVERY');"">" & Mark & "door</span> DELIVERY", answer)
+        Assert.Contains("SelectDelivery('DOOR DELIVERY');"">" & Mark & "DOOR</span> DELIVERY", answer)
         Assert.DoesNotContain("COURIER", answer)
     End Sub
 
@@ -56,7 +56,7 @@ Public Class MasterTests
         Dim answer As String = New Page().Ask("PO_Terms", "Word", "adv")
         Assert.Contains("InsertForm('ADVANCE TERMS','2');"">" & Mark & "adv</span>ANCE TERMS", answer)
         Assert.DoesNotContain("STANDARD", answer)
-        Assert.Contains("<li><a>" & Mark & "No Data Found</span></a><li>", New Page().Ask("PO_Terms", "Word", "zzz"))
+        Assert.Contains("<li><a>" & Mark & "No Data Found</span></a></li>", New Page().Ask("PO_Terms", "Word", "zzz"))
     End Sub
 
     <Fact>
@@ -76,21 +76,21 @@ Public Class MasterTests
     <Fact>
     Public Sub PS_DamageCategory()
         Dim answer As String = New Page().Ask("PS_DamageCategory", "Word", "tab")
-        Assert.Contains("SelectCategory('TABLETS','MC1');"">" & Mark & "tab</span>LETS", answer)
+        Assert.Contains("SelectCategory('TABLETS','MC1');"">" & Mark & "TAB</span>LETS", answer)
         Assert.DoesNotContain("INJECTIONS", answer)
     End Sub
 
     <Fact>
     Public Sub PS_MedCategory()
         Dim answer As String = New Page().Ask("PS_MedCategory", "Word", "inj")
-        Assert.Contains("InsertCategory('Injections','MC3');"">" & Mark & "inj</span>ections", answer)
+        Assert.Contains("InsertCategory('Injections','MC3');"">" & Mark & "Inj</span>ections", answer)
         Assert.DoesNotContain("Tablets", answer)
     End Sub
 
     <Fact>
     Public Sub PS_MedGroup()
         Dim answer As String = New Page().Ask("PS_MedGroup", "Word", "anti")
-        Assert.Contains("InsertGroup('Antibiotics','MG2');"">" & Mark & "anti</span>biotics", answer)
+        Assert.Contains("InsertGroup('Antibiotics','MG2');"">" & Mark & "Anti</span>biotics", answer)
         Assert.DoesNotContain("Analgesics", answer)
     End Sub
 
@@ -104,7 +104,7 @@ Public Class MasterTests
     <Fact>
     Public Sub LoadOtherCahrgesListsTheChargesOfTheGivenType()
         Dim answer As String = New Page().Ask("LoadOtherCahrges", "Word", "charges", "Type", "CT1", "id", "c9")
-        Assert.Contains("InsertCharges('Freight Charges','CH1','FRT','2.00','CT1','ADDITION','c9');"">Freight " & Mark & "charges</span>", answer)
+        Assert.Contains("InsertCharges('Freight Charges','CH1','FRT','2.00','CT1','ADDITION','c9');"">Freight " & Mark & "Charges</span>", answer)
         Assert.Contains("'Packing Charges','CH2'", answer)
         Assert.DoesNotContain("Cash Discount", answer)
     End Sub

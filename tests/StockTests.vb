@@ -15,7 +15,7 @@ Public Class StockTests
     <Fact>
     Public Sub PS_GetAltMedicineListListsTheOtherItemsOfTheGeneric()
         Dim answer As String = New Page().Ask("PS_GetAltMedicineList", "Word", "tab", "StCode", "S1", "Txid", "t1", "itemcode", "IT1")
-        Assert.Contains("SelectMedicine('CALPOL 650 TAB','IT2', 'CAL650', 'TAB','MC1','20','P','15.00','30.00','TAB','UN1','' ,'N','Y','Y','15','2','30','t1' );"">CALPOL 650 " & Mark & "tab</span>(CAL650)", answer)
+        Assert.Contains("SelectMedicine('CALPOL 650 TAB','IT2', 'CAL650', 'TAB','MC1','20','P','15.00','30.00','TAB','UN1','' ,'N','Y','Y','15','2','30','t1' );"">CALPOL 650 " & Mark & "TAB</span>(CAL650)", answer)
         Assert.DoesNotContain("PARACETAMOL", answer)
         Assert.Contains("No data found", New Page().Ask("PS_GetAltMedicineList", "Word", "", "StCode", "S1", "Txid", "t1", "itemcode", "IT4"))
     End Sub
@@ -24,14 +24,14 @@ Public Class StockTests
     Public Sub PS_GetStoreMedStockListByDescription()
         Dim answer As String = New Page().Ask("PS-GetStoreMedStockList", "StoreCode", "S1", "MgCode", "", "searchval", "para", "Mode", "", "ReqHoCode", "MH1", "FromStCode", "S2")
         ' SOQ 110: the requesting store S2 holds 40 of its maximum 150; ORGQOH: those 40
-        Assert.Contains("InsertMedDetailsStore('PARACETAMOL 500 TAB','IT1','PCM500','MC1','TABLETS','110.00','TAB','5','10' ,'N','40.00');"">" & Mark & "para</span>CETAMOL 500 TAB <i style=""padding-left:10px; float:right""> 100.00</i>", answer)
+        Assert.Contains("InsertMedDetailsStore('PARACETAMOL 500 TAB','IT1','PCM500','MC1','TABLETS','110.00','TAB','5','10' ,'N','40.00');"">" & Mark & "PARA</span>CETAMOL 500 TAB <i style=""padding-left:10px; float:right""> 100.00</i>", answer)
         Assert.DoesNotContain("CALPOL", answer)
     End Sub
 
     <Fact>
     Public Sub PS_GetStoreMedStockListByAliasInACategory()
         Dim answer As String = New Page().Ask("PS-GetStoreMedStockList", "StoreCode", "S1", "MgCode", "MC1", "searchval", "c", "Mode", "A", "ReqHoCode", "MH1", "FromStCode", "")
-        Assert.Contains("'CALPOL 650 TAB','IT2','CAL650','MC1','TABLETS','0.00','TAB','2','15' ,'N','0.00');"">" & Mark & "c</span>AL650</a>", answer)
+        Assert.Contains("'CALPOL 650 TAB','IT2','CAL650','MC1','TABLETS','0.00','TAB','2','15' ,'N','0.00');"">" & Mark & "C</span>AL650</a>", answer)
         Assert.Contains("'PCM500'", answer)
         Assert.DoesNotContain("GLV", answer)
         Assert.Contains("No Item Found on Selected Store", New Page().Ask("PS-GetStoreMedStockList", "StoreCode", "S1", "MgCode", "MC2", "searchval", "c", "Mode", "A", "ReqHoCode", "MH1", "FromStCode", ""))
@@ -40,7 +40,7 @@ Public Class StockTests
     <Fact>
     Public Sub PS_GetStoreRetMedStockListListsWhatTheOutletHolds()
         Dim answer As String = New Page().Ask("PS_GetStoreRetMedStockList", "StoreCode", "S1", "OuCode", "OU2", "Mode", "", "MgCode", "", "searchval", "tab")
-        Assert.Contains("InsertMedReturnDetailsStore('Y','PARACETAMOL 500 TAB','IT1','PCM500','MC1','TABLETS');"">PARACETAMOL 500 " & Mark & "tab</span>", answer)
+        Assert.Contains("InsertMedReturnDetailsStore('Y','PARACETAMOL 500 TAB','IT1','PCM500','MC1','TABLETS');"">PARACETAMOL 500 " & Mark & "TAB</span>", answer)
         Assert.DoesNotContain("CALPOL", answer)
         Assert.Contains("No Items Found on Selected Store", New Page().Ask("PS_GetStoreRetMedStockList", "StoreCode", "S2", "OuCode", "OU2", "Mode", "", "MgCode", "", "searchval", "cal"))
     End Sub

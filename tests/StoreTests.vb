@@ -7,7 +7,7 @@ Public Class StoreTests
         Dim user As New Page()
         user.Ask("PS_SetMHCode", "MH_Code", "MH2", "CounterCode", "S3", "countername", "NORTH")
         Dim answer As String = user.Ask("INPN_GetOutlet", "Word", "pharmacy")
-        Assert.Contains("SelectOutlet('NORTH PHARMACY','OU3');"">NORTH " & Mark & "pharmacy</span>", answer)
+        Assert.Contains("SelectOutlet('NORTH PHARMACY','OU3');"">NORTH " & Mark & "PHARMACY</span>", answer)
         Assert.DoesNotContain("CASUALTY", answer)
     End Sub
 
@@ -24,7 +24,7 @@ Public Class StoreTests
     <Fact>
     Public Sub ST_GetOutletSRD()
         Dim answer As String = New Page().Ask("ST_GetOutletSRD", "Word", "ward", "OutletCode", "MH1")
-        Assert.Contains("SelectOutlet('WARD PHARMACY','OU2','N');"">" & Mark & "ward</span> PHARMACY", answer)
+        Assert.Contains("SelectOutlet('WARD PHARMACY','OU2','N');"">" & Mark & "WARD</span> PHARMACY", answer)
         Assert.DoesNotContain("CASUALTY", answer)
         Assert.Contains("No data found", New Page().Ask("ST_GetOutletSRD", "Word", "ward", "OutletCode", "MH2"))
     End Sub
@@ -33,7 +33,7 @@ Public Class StoreTests
     Public Sub GetClinicListsEveryClinicAndMarksTheWord()
         Dim answer As String = New Page().Ask("GetClinic", "Word", "north")
         Assert.Contains("SetClinic('MAIN CLINIC','MH1' );"">MAIN CLINIC</a>", answer)
-        Assert.Contains("SetClinic('NORTH CLINIC','MH2' );"">" & Mark & "north</span> CLINIC", answer)
+        Assert.Contains("SetClinic('NORTH CLINIC','MH2' );"">" & Mark & "NORTH</span> CLINIC", answer)
     End Sub
 
     <Fact>
