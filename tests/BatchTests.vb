@@ -17,6 +17,7 @@ Public Class BatchTests
         Dim answer As String = New Page().Ask("PS_GetMedicineSingleBatchDetails", "Word", "para", "StCode", "S1")
         Assert.Contains("'B099','31/01/2027','P','19.00','10','5','TX1','12.00','12.00','GR1','10/02/2026','G','1','7.00','P','SU2','40','BC099','50','5','10' );", answer)
         Assert.DoesNotContain("B100", answer)
+        Assert.Contains("'CROCIN (DS) SYRUP','IT5'", New Page().Ask("PS_GetMedicineSingleBatchDetails", "Word", "(ds", "StCode", "S1"))
     End Sub
 
     <Fact>
@@ -25,6 +26,9 @@ Public Class BatchTests
         Assert.Contains("SelectSingleMedicine('CALPOL 650 TAB','IT2',", answer)
         Assert.Contains("'C650','31/03/2027','S','30.00','15','2','TX2','5.00','5.00','PO2','01/03/2026','P','1','12.00','P','SU2','20.00','BC650','30','8901002','SHELF B2','t2' );", answer)
         Assert.DoesNotContain("PARACETAMOL", answer)
+        Dim bracket As String = New Page().Ask("PS_GetAltMedicineSingleBatchDetails", "Word", "(ds", "StCode", "S1", "Txid", "t2", "itemcode", "IT1")
+        Assert.Contains("'CR/05','31/08/2027'", bracket)
+        Assert.Contains("'CHILDREN\u0027S SHELF','t2' );", bracket)
     End Sub
 
     <Fact>
@@ -36,6 +40,7 @@ Public Class BatchTests
         Dim nonBatch As String = New Page().Ask("PS_GetItemBatchesForStockAdjustment", "Word", "", "ItemCode", "IT4", "StoreCode", "S1")
         Assert.Contains("batchNo='NB' isBatchRqd='N'", nonBatch)
         Assert.Contains("<td> </td><td> </td><td>500.00</td><td>8.00</td><td>GLOBAL MEDS</td>", nonBatch)
+        Assert.Contains("data-supplier='D&#39;SOUZA &amp; SONS' ><td>CR/05</td>", New Page().Ask("PS_GetItemBatchesForStockAdjustment", "Word", "", "ItemCode", "IT5", "StoreCode", "S1"))
     End Sub
 
     <Fact>
@@ -46,6 +51,9 @@ Public Class BatchTests
         Assert.Contains("data-rate='8.500' data-sucode='SU1' data-qty='60.00' data-doctype='P'", answer)
         Assert.Contains("data-batchno='B100'", answer)
         Assert.DoesNotContain("B099", answer)
+        Dim quoted As String = user.Ask("PS_GetItemBatchesForReturn", "Word", "", "ItemCode", "IT5", "StoreCode", "S1", "PucSlno", "")
+        Assert.Contains("data-supplier='D&#39;SOUZA &amp; SONS' data-batchrqd='Y' data-batchno='CR/05'", quoted)
+        Assert.Contains("<td style='text-align:left;'>D&#39;SOUZA &amp; SONS</td></tr>", quoted)
     End Sub
 
     <Fact>

@@ -27,6 +27,9 @@ Public Class ItemTests
         Dim byPurchase As String = New Page().Ask("INPN_GetPurchaseorderMedicineDetails", "Word", "a", "stcode", "S1", "PucSlno", "PO2")
         Assert.Contains("'CALPOL 650 TAB','IT2'", byPurchase)
         Assert.DoesNotContain("PARACETAMOL", byPurchase)
+        Dim bracket As String = New Page().Ask("INPN_GetPurchaseorderMedicineDetails", "Word", "(ds", "stcode", "S1")
+        Assert.Contains("'UN1','DR. REDDY\u0027S LABS' ,'N'", bracket)
+        Assert.Contains("CROCIN " & Mark & "(DS</span>) SYRUP &nbsp;  (CRO-DS)", bracket)
     End Sub
 
     <Fact>
@@ -34,6 +37,8 @@ Public Class ItemTests
         Dim answer As String = New Page().Ask("INPN_GetPurchaseorderMedicineDetailsCode", "Word", "cal", "stcode", "S1", "SuCode", "")
         Assert.Contains("SelectMedicineCode('CALPOL 650 TAB','IT2', 'CAL650', 'TAB','MC1','20.00','P','15.00','30.00','TAB','UN1','SUN PHARMA' ,'N','Y','Y','15','2','30','2.50','2.50','0.00' );"">" & Mark & "CAL</span>650", answer)
         Assert.DoesNotContain("PCM500", answer)
+        Dim apostrophe As String = New Page().Ask("INPN_GetPurchaseorderMedicineDetailsCode", "Word", "cro", "stcode", "S1", "SuCode", "")
+        Assert.Contains("'TAB','UN1','DR. REDDY\u0027S LABS' ,'N'", apostrophe)
     End Sub
 
     <Fact>
@@ -42,6 +47,9 @@ Public Class ItemTests
         Assert.Contains("SelectMedicine('SURGICAL GLOVES','IT4', 'GLV', 'SUR','MC2','500.00'", answer)
         Assert.DoesNotContain("PARACETAMOL", answer)
         Assert.Contains("No Data Found", New Page().Ask("PS_DamageItem", "Word", "para", "stcode", "S1", "catName", "surgical items"))
+        Dim quoted As String = New Page().Ask("PS_DamageItem", "Word", "gauze", "stcode", "S1", "catName", "")
+        Assert.Contains("SelectMedicine('GAUZE SWAB 4\&quot; X 4\&quot;','IT6', 'GZ4',", quoted)
+        Assert.Contains("GAUZE</span> SWAB 4&quot; X 4&quot;</a>", quoted)
     End Sub
 
     <Fact>
@@ -52,6 +60,9 @@ Public Class ItemTests
         Assert.Contains("SelectMedicine('PARACETAMOL 500 TAB','IT1', 'PCM500', 'TAB','MC1','100.00','P','10.00','20.00','TAB','UN1','CIPLA LTD' ,'N','Y','Y','TX1','GST 12 PERCENT','N','12.00' );", answer)
         Assert.Contains("'CALPOL 650 TAB','IT2'", answer)
         Assert.DoesNotContain("AMOXYCILLIN", answer)
+        Dim bracket As String = user.Ask("STK_GetItemsForStockAdjustment", "Word", "(ds", "stcode", "S1", "supCode", "")
+        Assert.Contains("'UN1','DR. REDDY\u0027S LABS' ,'N'", bracket)
+        Assert.Contains("CROCIN " & Mark & "(DS</span>) SYRUP(CRO-DS)", bracket)
     End Sub
 
     <Fact>
@@ -72,6 +83,8 @@ Public Class ItemTests
         Dim items As String = New Page().Ask("PS_GetMedicineDetails", "Word", "g", "StCode", "S1", "OuCode", "OU1", "Type", "MED", "McCode", "MC2")
         Assert.Contains("SelectMedicine('SURGICAL GLOVES','IT4', 'SUR','MC2','500.00','Y','N' );", items)
         Assert.DoesNotContain("PARACETAMOL", items)
+        Dim quoted As String = New Page().Ask("PS_GetMedicineDetails", "Word", "gauze", "StCode", "S1", "OuCode", "OU1", "Type", "MED", "McCode", "")
+        Assert.Contains("SelectMedicine('GAUZE SWAB 4\&quot; X 4\&quot;','IT6', 'SUR','MC2','25.00','Y','N' );"">" & Mark & "GAUZE</span> SWAB 4&quot; X 4&quot;(GZ4)", quoted)
     End Sub
 
     <Fact>

@@ -35,6 +35,7 @@ Public Class MasterTests
         Dim answer As String = New Page().Ask("PO_GetTax", "Word", "5 per", "sIndex", "3")
         Assert.Contains("SelectTax('GST 5 PERCENT','TX2','Y','5.00','5.00','5.00','3' );"">GST " & Mark & "5 PER</span>CENT", answer)
         Assert.DoesNotContain("GST 12", answer)
+        Assert.Contains("SelectTax('GST 18% (CGST+SGST)','TX3',", New Page().Ask("PO_GetTax", "Word", "(cgst", "sIndex", "3"))
     End Sub
 
     <Fact>
@@ -57,6 +58,7 @@ Public Class MasterTests
         Assert.Contains("InsertForm('ADVANCE TERMS','2');"">" & Mark & "adv</span>ANCE TERMS", answer)
         Assert.DoesNotContain("STANDARD", answer)
         Assert.Contains("<li><a>" & Mark & "No Data Found</span></a></li>", New Page().Ask("PO_Terms", "Word", "zzz"))
+        Assert.Contains("InsertForm('SUPPLIER\u0027S TERMS','3');"">" & Mark & "supp</span>LIER&#39;S TERMS", New Page().Ask("PO_Terms", "Word", "supp"))
     End Sub
 
     <Fact>
@@ -64,6 +66,7 @@ Public Class MasterTests
         Dim answer As String = New Page().Ask("PO_GetPayment", "Word", "credit")
         Assert.Contains("InsertPoPayment('Credit 30 Days','PM2');"">" & Mark & "credit</span> 30 Days", answer)
         Assert.DoesNotContain("Cash", answer)
+        Assert.Contains("InsertPoPayment('Buyer\u0027s Credit','PM3');", answer)
     End Sub
 
     <Fact>
@@ -71,6 +74,7 @@ Public Class MasterTests
         Dim answer As String = New Page().Ask("PS_SalesCategory", "Filter", "surg items", "senderName", "txtCat")
         Assert.Contains("InsertCategories('MC2','SURGICAL ITEMS','txtCat');"">" & Mark & "SURG</span>ICAL " & Mark & "ITEMS</span>", answer)
         Assert.Equal("", New Page().Ask("PS_SalesCategory", "Filter", "surg tablets", "senderName", "txtCat"))
+        Assert.Contains("InsertCategories('MC4','CHILDREN\u0027S SYRUPS','txtCat');"">" & Mark & "CHILDREN</span>&#39;S SYRUPS", New Page().Ask("PS_SalesCategory", "Filter", "children", "senderName", "txtCat"))
     End Sub
 
     <Fact>
@@ -85,6 +89,7 @@ Public Class MasterTests
         Dim answer As String = New Page().Ask("PS_MedCategory", "Word", "inj")
         Assert.Contains("InsertCategory('Injections','MC3');"">" & Mark & "Inj</span>ections", answer)
         Assert.DoesNotContain("Tablets", answer)
+        Assert.Contains("InsertCategory('Children\u0027s Syrups','MC4');", New Page().Ask("PS_MedCategory", "Word", "child"))
     End Sub
 
     <Fact>
@@ -92,6 +97,7 @@ Public Class MasterTests
         Dim answer As String = New Page().Ask("PS_MedGroup", "Word", "anti")
         Assert.Contains("InsertGroup('Antibiotics','MG2');"">" & Mark & "Anti</span>biotics", answer)
         Assert.DoesNotContain("Analgesics", answer)
+        Assert.Contains("InsertGroup('Parkinson\u0027s Drugs','MG3');", New Page().Ask("PS_MedGroup", "Word", "park"))
     End Sub
 
     <Fact>
@@ -99,6 +105,7 @@ Public Class MasterTests
         Dim answer As String = New Page().Ask("PS_MedRackname", "Word", "shelf")
         Assert.Contains("InsertRack('Shelf B2','RK2');"">" & Mark & "shelf</span> B2", answer)
         Assert.DoesNotContain("Rack A1", answer)
+        Assert.Contains("InsertRack('Children\u0027s Shelf','RK3');", answer)
     End Sub
 
     <Fact>

@@ -10,6 +10,9 @@ Public Class StockTests
         Assert.Contains("SelectMedicine('PARACETAMOL 500 TAB','IT1', 'PCM500', 'TAB','MC1','40','P','10.00','20.00','TAB','UN1','' ,'N','Y','Y','10','5','50' );", answer)
         Assert.Contains("'AMOXYCILLIN 250 CAP','IT3'", answer)
         Assert.DoesNotContain("CALPOL", answer)
+        user.Ask("PS_SetMHCode", "MH_Code", "MH1", "CounterCode", "S1", "countername", "MAIN")
+        Assert.Contains("'CROCIN (DS) SYRUP','IT5'", user.Ask("PS_GetMedicineList", "Word", "(ds", "StCode", "S1"))
+        Assert.Contains("SelectMedicine('GAUZE SWAB 4\&quot; X 4\&quot;','IT6', 'GZ4',", user.Ask("PS_GetMedicineList", "Word", "gauze", "StCode", "S1"))
     End Sub
 
     <Fact>
@@ -18,6 +21,7 @@ Public Class StockTests
         Assert.Contains("SelectMedicine('CALPOL 650 TAB','IT2', 'CAL650', 'TAB','MC1','20','P','15.00','30.00','TAB','UN1','' ,'N','Y','Y','15','2','30','t1' );"">CALPOL 650 " & Mark & "TAB</span>(CAL650)", answer)
         Assert.DoesNotContain("PARACETAMOL", answer)
         Assert.Contains("No data found", New Page().Ask("PS_GetAltMedicineList", "Word", "", "StCode", "S1", "Txid", "t1", "itemcode", "IT4"))
+        Assert.Contains("CROCIN " & Mark & "(DS</span>) SYRUP(CRO-DS)", New Page().Ask("PS_GetAltMedicineList", "Word", "(ds", "StCode", "S1", "Txid", "t1", "itemcode", "IT1"))
     End Sub
 
     <Fact>

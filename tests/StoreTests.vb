@@ -9,6 +9,9 @@ Public Class StoreTests
         Dim answer As String = user.Ask("INPN_GetOutlet", "Word", "pharmacy")
         Assert.Contains("SelectOutlet('NORTH PHARMACY','OU3');"">NORTH " & Mark & "PHARMACY</span>", answer)
         Assert.DoesNotContain("CASUALTY", answer)
+        ' The word is matched as typed, and the name is encoded.
+        user.Ask("PS_SetMHCode", "MH_Code", "MH1", "CounterCode", "S1", "countername", "MAIN")
+        Assert.Contains("SelectOutlet('DAY CARE (24 HRS) &amp; OPD','OU4');"">DAY CARE " & Mark & "(24</span> HRS) &amp; OPD", user.Ask("INPN_GetOutlet", "Word", "(24"))
     End Sub
 
     <Fact>
@@ -42,6 +45,8 @@ Public Class StoreTests
         Assert.Contains("SelectStore('SURGICAL STORE','S2');"">SURGICAL " & Mark & "STORE</span>", answer)
         Assert.DoesNotContain("MAIN STORE", answer)
         Assert.DoesNotContain("NORTH STORE", answer)
+        Dim bracket As String = New Page().Ask("ST_GetStores", "Word", "(annex", "MhCode", "MH1", "St_Code", "S1")
+        Assert.Contains("SelectStore('DRUG STORE (ANNEX)','S4');"">DRUG STORE " & Mark & "(ANNEX</span>)", bracket)
     End Sub
 
     <Fact>
