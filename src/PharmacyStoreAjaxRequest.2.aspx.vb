@@ -70,7 +70,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
     Dim sbHTML As New StringBuilder
     Try
       Dim SQLStr As String
-      SQLStr = " MEDDESC.ITC_DESC like '%" & Word.ToUpper().Replace("'", "''") & "%'"
+      SQLStr = " UPPER(MEDDESC.ITC_DESC) like '%" & Word.ToUpper().Replace("'", "''") & "%'"
 
       dtMain = objIND.GetMedicine(stcode, SQLStr, "", medtype, "", Word)
       If dtMain.Rows.Count > 0 And Not IsNothing(dtMain) Then

@@ -17,7 +17,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             Dim dt As New DataTable
             Dim val As String = ""
             Dim sb As New StringBuilder()
-            val = "(MEDDESC.IT_CODE LIKE '" & "%" + Word.ToUpper().Replace("'", "''") & "%'  OR MEDDESC.ITC_DESC like '" & "%" + Word.ToUpper().Replace("'", "''") & "%' OR MEDDESC.ITC_ALIAS LIKE '" & "%" + Word.ToUpper().Replace("'", "''") & "%')"
+            val = "(UPPER(MEDDESC.IT_CODE) LIKE '" & "%" + Word.ToUpper().Replace("'", "''") & "%'  OR UPPER(MEDDESC.ITC_DESC) like '" & "%" + Word.ToUpper().Replace("'", "''") & "%' OR UPPER(MEDDESC.ITC_ALIAS) LIKE '" & "%" + Word.ToUpper().Replace("'", "''") & "%')"
             dt = New PharmacyStoreBLL().GetMedicineDetailsForIssue(StCode, val, "", "")
             sb.AppendLine("<Ul>")
             Dim dr As DataRow
@@ -43,7 +43,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             Dim sb As New StringBuilder()
             Dim _PharmacyStoreBLL As New PharmacyStoreBLL
             Dim val As String = ""
-            val = "(MEDDESC.IT_CODE LIKE '" & "%" + Word.ToUpper().Replace("'", "''") & "%'  OR MEDDESC.ITC_DESC like '" & "%" + Word.ToUpper().Replace("'", "''") & "%' OR MEDDESC.ITC_ALIAS LIKE '" & "%" + Word.ToUpper().Replace("'", "''") & "%')"
+            val = "(UPPER(MEDDESC.IT_CODE) LIKE '" & "%" + Word.ToUpper().Replace("'", "''") & "%'  OR UPPER(MEDDESC.ITC_DESC) like '" & "%" + Word.ToUpper().Replace("'", "''") & "%' OR UPPER(MEDDESC.ITC_ALIAS) LIKE '" & "%" + Word.ToUpper().Replace("'", "''") & "%')"
             dt = _PharmacyStoreBLL.GetAlternateMedicineDetailsForIssue(StCode, val, "", itemcode)
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("<Ul>")

@@ -16,7 +16,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
 
         Try
 
-            strWhere = " (MEDDESC.IT_CODE LIKE '%" + Word.ToUpper.Replace("'", "''") + "%'  OR MEDDESC.ITC_DESC like '%" + Word.ToUpper.Replace("'", "''") + "%' OR MEDDESC.ITC_ALIAS LIKE '%" + Word.ToUpper.Replace("'", "''") + "%')"
+            strWhere = " (UPPER(MEDDESC.IT_CODE) LIKE '%" + Word.ToUpper.Replace("'", "''") + "%'  OR UPPER(MEDDESC.ITC_DESC) like '%" + Word.ToUpper.Replace("'", "''") + "%' OR UPPER(MEDDESC.ITC_ALIAS) LIKE '%" + Word.ToUpper.Replace("'", "''") + "%')"
 
             Dim Phbl As New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL
             Dim dtpharpar As DataTable
@@ -102,8 +102,8 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
 
         Try
 
-            strWhere = " (MEDDESC.ITC_DESC like '%" + Word.ToUpper.Replace("'", "''") + _
-                        "%' OR MEDDESC.ITC_ALIAS like '%" + Word.ToUpper.Replace("'", "''") + "%') "
+            strWhere = " (UPPER(MEDDESC.ITC_DESC) like '%" + Word.ToUpper.Replace("'", "''") + _
+                        "%' OR UPPER(MEDDESC.ITC_ALIAS) like '%" + Word.ToUpper.Replace("'", "''") + "%') "
 
             dtItems = StoreBO.GetMedicine(stcode, strWhere, SuCode, "", pucslno, Word)
 

@@ -22,16 +22,16 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
 
         Try
             If catName <> "" Then
-                search = " MEDDESC.ITC_DESC like '%" & Word.ToUpper().Replace("'", "''") & "%' AND MEDCATEGORY.MCC_DESC = UPPER('" & catName.Replace("'", "''") & "')"
+                search = " UPPER(MEDDESC.ITC_DESC) like '%" & Word.ToUpper().Replace("'", "''") & "%' AND UPPER(MEDCATEGORY.MCC_DESC) = UPPER('" & catName.Replace("'", "''") & "')"
             Else
-                search = "   MEDDESC.ITC_DESC like '%" & Word.ToUpper().Replace("'", "''") & "%'"
+                search = "   UPPER(MEDDESC.ITC_DESC) like '%" & Word.ToUpper().Replace("'", "''") & "%'"
             End If
 
             dt = ObjPharmacy.GetMedicine(stcode, search, "", "", "", "")
             If dt.Rows.Count > 0 And Not IsNothing(dt) Then
                 sb.AppendLine("<Ul>")
             Else
-                sb.AppendLine("<Ul id='spnError'><li style=""color:Red;""><b> No Data Found </b></li></>")
+                sb.AppendLine("<Ul id='spnError'><li style=""color:Red;""><b> No Data Found </b></li></Ul>")
             End If
             Dim dr As DataRow
             For Each dr In dt.Rows
@@ -172,7 +172,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
         Dim sb As New Text.StringBuilder
 
         Try
-            search = " MEDDESC.ITC_ALIAS like '%" & Word.ToUpper().Replace("'", "''") & "%' "
+            search = " UPPER(MEDDESC.ITC_ALIAS) like '%" & Word.ToUpper().Replace("'", "''") & "%' "
 
             dt = ObjPharmacy.GetMedicine(stcode, search, sucode, "", "", Word)
             If dt.Rows.Count > 0 And Not IsNothing(dt) Then
