@@ -17,8 +17,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState
 
-#Region "Phrase 5 coding "
-
 #Region "Pharmacy Stock Adjustment"
 
     Private Sub PS_GetItemBatchesForStockAdjustment(ByVal sWord As String, ByVal ItemCode As String, ByVal StoreCode As String)
@@ -174,7 +172,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
         End Try
     End Sub
 
-#End Region
 #End Region
 
 End Class
