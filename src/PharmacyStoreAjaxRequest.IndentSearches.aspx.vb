@@ -131,22 +131,22 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
   End Sub
   'Store Issue Search
   Private Sub StoreIssueSearch(issdate As String, isno As String, stcode As String)
-    Dim objIndPre As New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL
+    Dim objPharmacyStore As New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL
     Dim dtIssueInfo As New DataTable
     Dim sbHTML As New System.Text.StringBuilder
     Dim filterCondi As String = ""
-    Dim dtisss As DateTime
+    Dim dtIssueDate As DateTime
     Dim objGen As New GenFunction
     Dim colCount As Integer
     Try
-      objGen.ConvertToDate(issdate.ToString(), dtisss, "dd/MM/yyyy")
+      objGen.ConvertToDate(issdate.ToString(), dtIssueDate, "dd/MM/yyyy")
       If isno <> "" Then
         filterCondi = "  AND SISMEDMAST.SI_NO LIKE '%" & isno.Replace("'", "''") & "%' "
       End If
       If issdate <> "" Then
-        filterCondi = filterCondi & " AND TO_CHAR (SISMEDMAST.SID_DATE, 'dd/mm/yyyy') = '" & dtisss.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "' "
+        filterCondi = filterCondi & " AND TO_CHAR (SISMEDMAST.SID_DATE, 'dd/mm/yyyy') = '" & dtIssueDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "' "
       End If
-      dtIssueInfo = objIndPre.LoadstoreDetails(stcode, filterCondi)
+      dtIssueInfo = objPharmacyStore.LoadstoreDetails(stcode, filterCondi)
       sbHTML.AppendLine("<div id='divStoreissue' class='LGShadow' >")
       sbHTML.AppendLine("   <h1>Store Issue</h1>")
       sbHTML.AppendLine("   " & vbTab & "<div id='DivOutPatListPending' style='Height:100%' >")

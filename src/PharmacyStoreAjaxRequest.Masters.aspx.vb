@@ -64,8 +64,8 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             If (dtStores.Rows.Count > 0 And Not IsNothing(dtStores)) Then
                 sw.AppendLine("<Ul>")
 
-                For Each drDrugInfo As DataRow In dtStores.Rows
-                    sw.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectStore('" & JsArg(drDrugInfo("PSC_DESC")) & "','" & JsArg(drDrugInfo("ST_CODE")) & "');"">" & HighlightMatches(drDrugInfo("PSC_DESC").ToString(), word, word.ToUpper()) & "</a></li>")
+                For Each drStore As DataRow In dtStores.Rows
+                    sw.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectStore('" & JsArg(drStore("PSC_DESC")) & "','" & JsArg(drStore("ST_CODE")) & "');"">" & HighlightMatches(drStore("PSC_DESC").ToString(), word, word.ToUpper()) & "</a></li>")
 
                 Next
 
@@ -85,12 +85,12 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
     Public Sub GetRackList(Optional ByVal word As String = "")
         Dim sw As New System.Text.StringBuilder()
         Dim SearchCriteria As String = ""
-        Dim DtVndrDetails As New DataTable
+        Dim DtRackDetails As New DataTable
         Try
-            DtVndrDetails = New PharmacyStoreBLL().GetRacklist(word)
-            If DtVndrDetails.Rows.Count > 0 Then
+            DtRackDetails = New PharmacyStoreBLL().GetRacklist(word)
+            If DtRackDetails.Rows.Count > 0 Then
                 sw.AppendLine("<Ul style='white-space: nowrap;'>")
-                For Each dr As DataRow In DtVndrDetails.Rows
+                For Each dr As DataRow In DtRackDetails.Rows
                     sw.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRack('" & JsArg(StrConv(dr("RKC_DESC"), VbStrConv.ProperCase)) & "','" & JsArg(dr("RK_CODE")) & "');"">" & HighlightMatches(CStr(IIf(Len(dr("RKC_DESC")) > 50, Left(StrConv(Trim(dr("RKC_DESC")), VbStrConv.ProperCase), 47) & "...", StrConv(Trim(dr("RKC_DESC")), VbStrConv.ProperCase))), word, word) & "</a></li>")
                 Next
                 sw.AppendLine("</Ul>")

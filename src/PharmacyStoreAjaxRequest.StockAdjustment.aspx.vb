@@ -24,7 +24,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
         Dim dr As DataRow
         Try
             Dim dt As New DataTable
-            Dim StrSql As New StringBuilder
+            Dim sbHTML As New StringBuilder
 
             Dim objCriteria As New Criteria
             Dim objHospitalSettingDto As IndentHospitalSettingsDto = New IndentHospitalSettingsDto
@@ -36,10 +36,10 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
 
             If Not IsNothing(dt) Then
 
-                StrSql.AppendLine("<div  class='tablestyle' style='overflow:hidden;width:99%;'>")
-                StrSql.AppendLine("<table  cellspacing='1' border='1px' style='border-top:none;width:100%;border: none;' id='TblAutocomplte'>")
-                StrSql.AppendLine("<tbody>")
-                StrSql.AppendLine("<tr><td><b>Batch#</b></td><td><b>Exp Date</b></td><td><b>Qty</b></td><td><b>Mrp</b></td><td><b>Supplier</b></td></tr>")
+                sbHTML.AppendLine("<div  class='tablestyle' style='overflow:hidden;width:99%;'>")
+                sbHTML.AppendLine("<table  cellspacing='1' border='1px' style='border-top:none;width:100%;border: none;' id='TblAutocomplte'>")
+                sbHTML.AppendLine("<tbody>")
+                sbHTML.AppendLine("<tr><td><b>Batch#</b></td><td><b>Exp Date</b></td><td><b>Qty</b></td><td><b>Mrp</b></td><td><b>Supplier</b></td></tr>")
                 If dt.Rows.Count > 0 Then
 
 
@@ -62,12 +62,12 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                         If BatchRqd = "N" Then
 
                             batchnO = dr("ITC_BATCHNO")
-                            StrSql.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & Rate & "' batchNo='" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "' isBatchRqd='" & dr("MCC_BATCHRQD") & "'expDate='" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "' data-sucode='" & HttpUtility.HtmlEncode(dr("SU_CODE")) & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "'data-itemType='" & ItemType & "' data-docno='" & HttpUtility.HtmlEncode(dr("ITC_DOCNO")) & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & HttpUtility.HtmlEncode(dr("ITC_SLNO")) & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "') data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & HttpUtility.HtmlEncode(dr("TX_CODE")) & "' data-barcode='" & HttpUtility.HtmlEncode(dr("PDN_BARCODE")) & "'  data-taxdesc='" & HttpUtility.HtmlEncode(dr("TXC_DESC")) & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "' >" & "<td> </td><td> </td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), DecimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "</td>" & "    " & "</tr>")
+                            sbHTML.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & Rate & "' batchNo='" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "' isBatchRqd='" & dr("MCC_BATCHRQD") & "'expDate='" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "' data-sucode='" & HttpUtility.HtmlEncode(dr("SU_CODE")) & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "'data-itemType='" & ItemType & "' data-docno='" & HttpUtility.HtmlEncode(dr("ITC_DOCNO")) & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & HttpUtility.HtmlEncode(dr("ITC_SLNO")) & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "') data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & HttpUtility.HtmlEncode(dr("TX_CODE")) & "' data-barcode='" & HttpUtility.HtmlEncode(dr("PDN_BARCODE")) & "'  data-taxdesc='" & HttpUtility.HtmlEncode(dr("TXC_DESC")) & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "' >" & "<td> </td><td> </td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), DecimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "</td>" & "    " & "</tr>")
 
                         ElseIf BatchRqd = "Y" Then
 
 
-                            StrSql.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & Rate & "' batchNO='" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "' isBatchRqd='" & dr("MCC_BATCHRQD") & "' data-sucode='" & HttpUtility.HtmlEncode(dr("SU_CODE")) & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "'data-itemType='" & ItemType & "' data-docno='" & HttpUtility.HtmlEncode(dr("ITC_DOCNO")) & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & HttpUtility.HtmlEncode(dr("ITC_SLNO")) & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "') data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & HttpUtility.HtmlEncode(dr("TX_CODE")) & "' data-barcode='" & HttpUtility.HtmlEncode(dr("PDN_BARCODE")) & "'  data-taxdesc='" & HttpUtility.HtmlEncode(dr("TXC_DESC")) & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "' >" & "<td>" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "</td><td>" & If(IsDBNull(dr("ITD_EXPDATE")), "", objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy")) & "</td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), DecimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "</td></tr>")
+                            sbHTML.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & Rate & "' batchNO='" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "' isBatchRqd='" & dr("MCC_BATCHRQD") & "' data-sucode='" & HttpUtility.HtmlEncode(dr("SU_CODE")) & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "'data-itemType='" & ItemType & "' data-docno='" & HttpUtility.HtmlEncode(dr("ITC_DOCNO")) & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & HttpUtility.HtmlEncode(dr("ITC_SLNO")) & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "') data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & HttpUtility.HtmlEncode(dr("TX_CODE")) & "' data-barcode='" & HttpUtility.HtmlEncode(dr("PDN_BARCODE")) & "'  data-taxdesc='" & HttpUtility.HtmlEncode(dr("TXC_DESC")) & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "' >" & "<td>" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "</td><td>" & If(IsDBNull(dr("ITD_EXPDATE")), "", objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy")) & "</td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), DecimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "</td></tr>")
 
                         End If
                         i = i + 1
@@ -75,12 +75,12 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
 
 
                 Else
-                    StrSql.AppendLine("<tr id='spnError'><td colspan='5'><b> No Data Found </b></td></tr>")
+                    sbHTML.AppendLine("<tr id='spnError'><td colspan='5'><b> No Data Found </b></td></tr>")
                 End If
-                StrSql.AppendLine("</tbody></table>")
-                StrSql.AppendLine("</div>")
+                sbHTML.AppendLine("</tbody></table>")
+                sbHTML.AppendLine("</div>")
             End If
-            Response.Write(StrSql.ToString())
+            Response.Write(sbHTML.ToString())
         Catch ex As Exception
             objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
@@ -89,25 +89,25 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
     Private Sub PS_GetItemBatches(ByVal sWord As String, ByVal ItemCode As String, ByVal StoreCode As String, ByVal sFrom As String)
         Dim objGen As New GenFunction
         Try
-            Dim StrSql As New StringBuilder
+            Dim sbHTML As New StringBuilder
             Dim dt As DataTable = New PharmacyStoreBLL().GetBatchDetails(sWord.ToUpper(), ItemCode, StoreCode, sFrom)
 
-            StrSql.AppendLine("<div  class='tablestyle' style='overflow:hidden;width:99%;'>")
-            StrSql.AppendLine("<table  cellspacing='1' border='1px' style='border-top:none;width:100%;border: none;' id='TblAutocomplte'>")
-            StrSql.AppendLine("<tbody>")
-            StrSql.AppendLine("<tr><td><b>Batch#</b></td><td><b>Exp Date</b></td><td><b>Qty</b></td><td><b>Mrp</b></td><td><b>Supplier</b></td></tr>")
+            sbHTML.AppendLine("<div  class='tablestyle' style='overflow:hidden;width:99%;'>")
+            sbHTML.AppendLine("<table  cellspacing='1' border='1px' style='border-top:none;width:100%;border: none;' id='TblAutocomplte'>")
+            sbHTML.AppendLine("<tbody>")
+            sbHTML.AppendLine("<tr><td><b>Batch#</b></td><td><b>Exp Date</b></td><td><b>Qty</b></td><td><b>Mrp</b></td><td><b>Supplier</b></td></tr>")
             If dt.Rows.Count > 0 Then
                 Dim i As Integer = 1
                 For Each dr As DataRow In dt.Rows
-                    StrSql.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & dr("ITN_PRATE") & "' data-batchno='" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "' data-expirydate='" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "' data-sucode='" & HttpUtility.HtmlEncode(dr("SU_CODE")) & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "' data-docno='" & HttpUtility.HtmlEncode(dr("ITC_DOCNO")) & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & HttpUtility.HtmlEncode(dr("ITC_SLNO")) & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "' data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & HttpUtility.HtmlEncode(dr("TX_CODE")) & "' data-barcode='" & HttpUtility.HtmlEncode(dr("PDN_BARCODE")) & "' data-taxdesc='" & HttpUtility.HtmlEncode(dr("TXC_DESC")) & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "' >" & "<td>" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "</td><td>" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "</td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), decimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "</td></tr>")
+                    sbHTML.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & dr("ITN_PRATE") & "' data-batchno='" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "' data-expirydate='" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "' data-sucode='" & HttpUtility.HtmlEncode(dr("SU_CODE")) & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "' data-docno='" & HttpUtility.HtmlEncode(dr("ITC_DOCNO")) & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & HttpUtility.HtmlEncode(dr("ITC_SLNO")) & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "' data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & HttpUtility.HtmlEncode(dr("TX_CODE")) & "' data-barcode='" & HttpUtility.HtmlEncode(dr("PDN_BARCODE")) & "' data-taxdesc='" & HttpUtility.HtmlEncode(dr("TXC_DESC")) & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "' >" & "<td>" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "</td><td>" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "</td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), decimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "</td></tr>")
                     i = i + 1
                 Next
             Else
-                StrSql.AppendLine("<tr id='spnError'><td colspan='5'><b> No Data Found </b></td></tr>")
+                sbHTML.AppendLine("<tr id='spnError'><td colspan='5'><b> No Data Found </b></td></tr>")
             End If
-            StrSql.AppendLine("</tbody></table>")
-            StrSql.AppendLine("</div>")
-            Response.Write(StrSql.ToString())
+            sbHTML.AppendLine("</tbody></table>")
+            sbHTML.AppendLine("</div>")
+            Response.Write(sbHTML.ToString())
         Catch ex As Exception
             objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
