@@ -15,7 +15,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
     Try
       Dim SQLStr As String
       If mhCode <> "0" And mhCode <> "" Then
-        SQLStr = " UPPER(OUC_DESC) like '%" & Word.ToUpper().Replace("'", "''") & "%' AND OUTLET.OUC_MHCODE = '" & mhCode.ToString().Trim().Replace("'", "''") & "'  and rownum <=50  "
+        SQLStr = " UPPER(OUC_DESC) like '%" & Word.ToUpper().Replace("'", "''") & "%' AND OUTLET.OUC_MHCODE = '" & mhCode.Trim().Replace("'", "''") & "'  and rownum <=50  "
       Else
         SQLStr = " UPPER(OUC_DESC) like '%" & Word.ToUpper().Replace("'", "''") & "%' and rownum <=50  "
       End If

@@ -21,7 +21,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
 
     Public Sub GetPOTermsTemplates(Optional ByVal word As String = "")
         Dim sb As New System.Text.StringBuilder
-        Dim SearchCriteria As String = ""
         Dim strwhere As String = ""
         Dim DtPoTermsTempList As New DataTable
 
@@ -84,7 +83,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
 
     Public Sub GetRackList(Optional ByVal word As String = "")
         Dim sw As New System.Text.StringBuilder()
-        Dim SearchCriteria As String = ""
         Dim DtRackDetails As New DataTable
         Try
             DtRackDetails = New PharmacyStoreBLL().GetRacklist(word)
@@ -109,7 +107,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
     End Sub
     Public Sub GetPoPayment(Optional ByVal word As String = "")
         Dim sw As New System.Text.StringBuilder()
-        Dim SearchCriteria As String = ""
         Dim DtPaymentDetails As New DataTable
         Try
             DtPaymentDetails = New PharmacyStoreBLL().GetPoPayment(word)

@@ -17,7 +17,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
         Return "<span style='color:red'>" & HttpUtility.HtmlEncode(word).Replace("$", "$$") & "</span>"
     End Function
     Public Sub PS_GetMedicineList(ByVal Word As String, ByVal stcode As String)
-        Dim obj As New IndentPreparationBLL()
         Dim dt As New DataTable
         Dim dtr As DataRow
         Dim sb As New StringBuilder
@@ -43,7 +42,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each dtr In dt.Rows
-                sb.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""" & "javascript:SelectMedicine('" & JsArg(dtr("ITC_DESC")) & "','" & JsArg(Server.UrlEncode(dtr("IT_CODE"))) & "', '" & JsArg(dtr("ITC_ALIAS")) & "', '" & JsArg(dtr("MCC_ALIAS")) & "','" & JsArg(dtr("MC_CODE")) & "','" & FormatNumber(dtr("ITN_QOH"), DecVal, , , TriState.False) & "','" & dtr("itc_purtype") & "','" & dtr("itn_lprate") & "','" & dtr("ITN_ORIGINALMRP") & "','" & JsArg(dtr("UNC_ALIAS")) & "','" & JsArg(dtr("UN_CODE")) & "','' ,'" & dtr("itc_fretype") & "','" & dtr("MCC_STOCKABLE") & "','" & dtr("MCC_BATCHRQD") & "','" & dtr("ITN_STRIP") & "','" & dtr("ITN_PACK") & "','" & dtr("BoxQty") & "' );" & """>" & HighlightWord(dtr("ITC_DESC") & "(" & dtr("ITC_ALIAS").ToString() & ")", Word) & "</a><i>" & HttpUtility.HtmlEncode(dtr("MCC_ALIAS").ToString()) & "</i> <i style=""padding-left:10px; float:right""> " & FormatNumber(dtr("ITN_QOH"), DecVal, , , TriState.False).ToString() & "</i><div class=""Clear""></div> </li>")
+                sb.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""" & "javascript:SelectMedicine('" & JsArg(dtr("ITC_DESC")) & "','" & JsArg(Server.UrlEncode(dtr("IT_CODE"))) & "', '" & JsArg(dtr("ITC_ALIAS")) & "', '" & JsArg(dtr("MCC_ALIAS")) & "','" & JsArg(dtr("MC_CODE")) & "','" & FormatNumber(dtr("ITN_QOH"), DecVal, , , TriState.False) & "','" & dtr("itc_purtype") & "','" & dtr("itn_lprate") & "','" & dtr("ITN_ORIGINALMRP") & "','" & JsArg(dtr("UNC_ALIAS")) & "','" & JsArg(dtr("UN_CODE")) & "','' ,'" & dtr("itc_fretype") & "','" & dtr("MCC_STOCKABLE") & "','" & dtr("MCC_BATCHRQD") & "','" & dtr("ITN_STRIP") & "','" & dtr("ITN_PACK") & "','" & dtr("BoxQty") & "' );" & """>" & HighlightWord(dtr("ITC_DESC") & "(" & dtr("ITC_ALIAS").ToString() & ")", Word) & "</a><i>" & HttpUtility.HtmlEncode(dtr("MCC_ALIAS").ToString()) & "</i> <i style=""padding-left:10px; float:right""> " & FormatNumber(dtr("ITN_QOH"), DecVal, , , TriState.False) & "</i><div class=""Clear""></div> </li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -56,7 +55,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
     End Sub
 
     Public Sub PS_GetAltMedicineList(ByVal Word As String, ByVal stcode As String, ByVal sid As String, Optional ByVal itemcode As String = "")
-        Dim obj As New IndentPreparationBLL()
         Dim storeDBLL As New PharmacyStoreBLL()
         Dim dt As New DataTable
         Dim dtr As DataRow
@@ -68,10 +66,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
 
             Dim Filter As String = " (UPPER(MEDDESC.ITC_DESC) like '%" & Word.ToUpper().Replace("'", "''") & "%' OR UPPER(MEDDESC.ITC_ALIAS) like '%" & Word.ToUpper().Replace("'", "''") & "%')"
             dt = storeDBLL.GetAlternateMedicineDetailsForIssue(stcode, Filter, "", itemcode)
-
-            If dt.Rows.Count > 0 Then
-
-            End If
 
             If (dt.Rows.Count > 0 And Not IsNothing(dt)) Then
                 sb.AppendLine("<Ul>")
@@ -97,8 +91,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
     Sub GetMedicineGroups(Optional ByVal word As String = "")
         Dim sb As New StringBuilder
         Dim dtResult As New DataTable
-        Dim strClassName As String = String.Empty
-        dtResult = New DataTable()
         Dim dr As DataRow
         Dim gen As GenFunction
         Try
@@ -123,8 +115,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
     Sub GetMedicineCategory(Optional ByVal word As String = "")
         Dim sb As New StringBuilder
         Dim dtResult As New DataTable
-        Dim strClassName As String = String.Empty
-        dtResult = New DataTable()
         Dim dr As DataRow
         Dim gen As GenFunction
         Try

@@ -17,7 +17,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
         Dim objBLL As New PharmacyStoreBLL
         Dim dtReorderList As New DataTable
         Dim strHTML As New System.Text.StringBuilder
-        Dim gvCss As String = ""
         Dim objGenFun As New GenFunction
         Try
             If (Min = 0 And Max = 0) Then Return
@@ -53,8 +52,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             strHTML.AppendLine("   </tr>")
             strHTML.AppendLine("     </thead>")
             strHTML.AppendLine("     <tbody >")
-            Dim cnt As Integer
-            cnt = 0
             Dim SlNo As Integer = 0
             Dim view As DataView = New DataView(dtReorderList)
             Dim dtCat As DataTable = view.ToTable(True, "MCC_DESC")
@@ -120,7 +117,7 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                     strscript.AppendLine("</ul>")
                 Case "MED"
                     If McCode.Trim.Length > 0 Then
-                        drSearchResults = dtMedicine.Select("[MC_CODE]='" & McCode.ToString.Replace("'", "''") & "'")
+                        drSearchResults = dtMedicine.Select("[MC_CODE]='" & McCode.Replace("'", "''") & "'")
                     Else
                         drSearchResults = dtMedicine.Select()
                     End If

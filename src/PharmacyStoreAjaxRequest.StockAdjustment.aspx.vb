@@ -26,7 +26,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
             Dim dt As New DataTable
             Dim sbHTML As New StringBuilder
 
-            Dim objCriteria As New Criteria
             Dim objHospitalSettingDto As IndentHospitalSettingsDto = New IndentHospitalSettingsDto
             Dim objIndentbll As New IndentBLL
             objHospitalSettingDto = objIndentbll.GetHospitalSettings()
@@ -47,7 +46,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                     Dim Rate As Double = 0.0
                     Dim ItemType As String = ""
                     Dim BatchRqd As String
-                    Dim batchnO As String
                     For Each dr In dt.Rows
                         Rate = If(IsDBNull(dr.Item("ITN_PRATE")), 0, dr.Item("ITN_PRATE"))
                         Select Case dr.Item("ITC_PURTYPE")
@@ -61,7 +59,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
                         BatchRqd = dr("MCC_BATCHRQD")
                         If BatchRqd = "N" Then
 
-                            batchnO = dr("ITC_BATCHNO")
                             sbHTML.AppendLine("<tr class='trclass'" & "tabindex='" & i & "' onclick='SetBatchItems(this)' data-taxper='" & dr("TXN_PURPER") & "' data-rate='" & Rate & "' batchNo='" & HttpUtility.HtmlEncode(dr("ITC_BATCHNO")) & "' isBatchRqd='" & dr("MCC_BATCHRQD") & "'expDate='" & objGen.GetDateString(dr("ITD_EXPDATE"), "dd/MM/yyyy") & "' data-sucode='" & HttpUtility.HtmlEncode(dr("SU_CODE")) & "' data-qty='" & dr("ITN_QTY") & "' data-doctype='" & dr("ITC_DOCTYPE") & "'data-itemType='" & ItemType & "' data-docno='" & HttpUtility.HtmlEncode(dr("ITC_DOCNO")) & "' data-docdate='" & objGen.GetDateString(dr("ITD_DOCDT"), "dd/MM/yyyy") & "' data-itcslno='" & HttpUtility.HtmlEncode(dr("ITC_SLNO")) & "' data-prate='" & dr("ITN_PRATE") & "' data-purtype='" & dr("ITC_PURTYPE") & "' data-mrptype='" & dr("ITC_MRPTYPE") & "') data-mrp='" & dr("ITN_MRP") & "' data-itnstrip='" & dr("ITN_STRIP") & "' data-itnbox='" & dr("ITN_PACK") & "' data-qtyinbx='" & dr("QtyInBox") & "' data-origmrp='" & dr("ITN_ORIGINALMRP") & "' data-txcode='" & HttpUtility.HtmlEncode(dr("TX_CODE")) & "' data-barcode='" & HttpUtility.HtmlEncode(dr("PDN_BARCODE")) & "'  data-taxdesc='" & HttpUtility.HtmlEncode(dr("TXC_DESC")) & "' data-salper='" & dr("TXN_SALPER") & "' data-supplier='" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "' >" & "<td> </td><td> </td><td>" & dr("ITN_QTY") & "</td><td>" & FormatNumber(dr("ITN_MRP"), DecimalCount, TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td><td>" & HttpUtility.HtmlEncode(dr("SUC_NAME")) & "</td>" & "    " & "</tr>")
 
                         ElseIf BatchRqd = "Y" Then

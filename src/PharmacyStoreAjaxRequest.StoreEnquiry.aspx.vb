@@ -198,7 +198,6 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
 
     Sub GetOtherCharges(Optional ByVal word As String = "")
 
-        Dim objPhar As New PharmacyStoreBLL
         Dim sb As New System.Text.StringBuilder
         Dim id As String
         Dim dtFound As New DataTable

@@ -23,8 +23,6 @@ Partial Public Class PharmacyStore_PharmacyStoreAjaxRequest
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         sysdate = Date.Today
 
-
-        Dim objGenFun As New GenFunction
         If Len(Session("UserCode")) <= 0 Then
             Response.Write("Session Expired.")
             Exit Sub
