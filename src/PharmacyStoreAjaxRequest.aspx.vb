@@ -297,18 +297,14 @@ Partial Public Class PharmacyStore_PharmacyStoreAjaxRequest
             sb.AppendLine("<td style='width:5px'></td>")
             sb.AppendLine("<td>" & drw("ITN_QTY") & "</td>")
             sb.AppendLine("<td style='width:5px'></td>")
-            If Not IsDBNull(drw("ITC_MRPTYPE")) Then
-                Select Case drw("ITC_MRPTYPE").ToString
-                    Case "P"
-                        sb.AppendLine("<td> Pack </td>")
-                    Case "S"
-                        sb.AppendLine("<td> Strip </td>")
-                    Case Else
-                        sb.AppendLine("<td></td>")
-                End Select
-            Else
-                sb.AppendLine("<td></td>")
-            End If
+            Select Case drw("ITC_MRPTYPE").ToString
+                Case "P"
+                    sb.AppendLine("<td> Pack </td>")
+                Case "S"
+                    sb.AppendLine("<td> Strip </td>")
+                Case Else
+                    sb.AppendLine("<td></td>")
+            End Select
             sb.AppendLine("<td style='width:5px'></td>")
             sb.AppendLine("<td>" & FormatNumber(drw("ITN_MRP"), Convert.ToInt32(decimalCount), TriState.UseDefault, TriState.UseDefault, TriState.False) & "</td>")
             sb.AppendLine("</tr>")
