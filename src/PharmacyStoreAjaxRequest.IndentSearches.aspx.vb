@@ -240,18 +240,8 @@ Partial Class PharmacyStore_PharmacyStoreAjaxRequest
   End Sub
 
   Private Function HighlightMatch(text As String, word As String) As String
-    Dim sb As New StringBuilder
-    Dim last As Integer = 0
-    If word <> "" Then
-      Dim marked As String = "<span style='color:red'>{0}</span>"
-      For Each m As Match In Regex.Matches(text, Regex.Escape(word), RegexOptions.IgnoreCase)
-        sb.Append(HttpUtility.HtmlEncode(text.Substring(last, m.Index - last)))
-        sb.Append(String.Format(marked, HttpUtility.HtmlEncode(m.Value)))
-        last = m.Index + m.Length
-      Next
-    End If
-    sb.Append(HttpUtility.HtmlEncode(text.Substring(last)))
-    Return sb.ToString()
+    If word <> "" Then Return HighlightWord(text, word)
+    Return HttpUtility.HtmlEncode(text)
   End Function
 
 End Class
